@@ -330,6 +330,66 @@ errorCatch:
     End Sub
 
     '**********
+    'Public Sub PutDowelSym
+    'Desc. : Abstract dowel pin symbols from view
+    '**********
+    Public Sub PutDowelSym(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+        ' Each dowel pin symbol is written from its annotation's display data: its lines, then its
+        ' arcs, each added to the view block when one is given.
+        Dim swDowelSym As DowelSymbol = Nothing
+        Dim swAnnot As Annotation = Nothing
+        Dim swDispData As DisplayData = Nothing
+        Dim pLine As Object = Nothing, swArc As Object = Nothing
+        Dim dSrc(2) As Double, dDst(2) As Double
+        Dim swSrcPt As Point3, swDstPt As Point3, swCntPt As Point3
+        Dim dArcRad As Double
+        Dim lDefArc As Boolean
+        Dim iat As Long
+        Dim lWdRef As Long
+
+        swDowelSym = swAView.GetFirstDowelSymbol
+        While Not IsNothing(swDowelSym)
+            swAnnot = swDowelSym.GetAnnotation
+            swDispData = swAnnot.GetDisplayData
+            If Not IsNothing(swDispData) Then
+                PutAnnotDbAttr(swAnnot)  'for Color & Line Name
+                For iat = 0 To swDispData.GetLineCount - 1
+                    pLine = swDispData.GetLineAtIndex3(iat)
+                    ' Elements 4-5 and 7-8 are the start and end x,y, in metres on the sheet.
+                    dSrc(0) = CDbl(pLine(4)) * 1000 / viewScaleRatio
+                    dSrc(1) = CDbl(pLine(5)) * 1000 / viewScaleRatio
+                    dDst(0) = CDbl(pLine(7)) * 1000 / viewScaleRatio
+                    dDst(1) = CDbl(pLine(8)) * 1000 / viewScaleRatio
+                    lWdRef = PutLineAn(dSrc(0), dSrc(1), dDst(0), dDst(1), viewScaleRatio)
+                    Call AddBlockArray(viweBlkObj, lWdRef)
+                Next
+                For iat = 0 To swDispData.GetArcCount - 1
+                    swArc = swDispData.GetArcAtIndex2(iat)
+                    ' Start at 4-5, end at 7-8, centre at 10-11 and the direction at 16, as for
+                    ' cosmetic threads.
+                    swSrcPt.x = CDbl(swArc(4)) * 1000 / viewScaleRatio
+                    swSrcPt.y = CDbl(swArc(5)) * 1000 / viewScaleRatio
+                    swDstPt.x = CDbl(swArc(7)) * 1000 / viewScaleRatio
+                    swDstPt.y = CDbl(swArc(8)) * 1000 / viewScaleRatio
+                    swCntPt.x = CDbl(swArc(10)) * 1000 / viewScaleRatio
+                    swCntPt.y = CDbl(swArc(11)) * 1000 / viewScaleRatio
+                    dArcRad = Math.Sqrt((swSrcPt.x - swCntPt.x) ^ 2 + (swSrcPt.y - swCntPt.y) ^ 2)
+                    lDefArc = swArc(16)
+                    lWdRef = PutArcAn(swSrcPt, swDstPt, swCntPt, dArcRad, lDefArc, viewScaleRatio)
+                    Call AddBlockArray(viweBlkObj, lWdRef)
+                Next
+            End If
+            swDowelSym = swDowelSym.GetNext
+        End While
+
+        pLine = Nothing
+        swArc = Nothing
+        swDispData = Nothing
+        swAnnot = Nothing
+        swDowelSym = Nothing
+    End Sub
+
+    '**********
     'Desc. : Create annotations of view
     'Arg. : ByVal swAView As View, ByVal viewPos, ByVal viweBlkObj, ByVal viewSR As Double, ByVal baseSR As Double
     '**********

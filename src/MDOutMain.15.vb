@@ -55,6 +55,110 @@ Partial Module MDOutMain
     End Sub
 
     ''' <summary>
+    ''' Writes every edge of every loop of the face as an entity and adds each one to the boundary
+    ''' group. dHatchPt is set to a point on the outer loop: the middle of its first edge when that
+    ''' is a line, otherwise the edge's start; MakeHatches tries the points around it.
+    ''' </summary>
+    Sub CreateEdges(ByVal swFace As SolidWorks.Interop.sldworks.Face2, ByVal vEntArr As Object, ByRef dHatchPt() As Double, ByVal viewPos As Object, ByVal viewSR As Double, ByVal baseSR As Double)
+        Dim swLoop As SolidWorks.Interop.sldworks.Loop2 = Nothing
+        Dim swEdge As SolidWorks.Interop.sldworks.Edge = Nothing
+        Dim swCurve As SolidWorks.Interop.sldworks.Curve = Nothing
+        Dim swCurvePData As SolidWorks.Interop.sldworks.CurveParamData = Nothing
+        Dim vEdges As Object = Nothing
+        Dim vParams As Object = Nothing
+        Dim edgeXform As Object = Nothing
+        Dim cmSp(2) As Double, cmEp(2) As Double, cmCp(2) As Double
+        Dim sp As Point3, ep As Point3, cp As Point3
+        Dim iType As Integer
+        Dim dAxZ As Double
+        Dim lEnt As Long
+        Dim bSeed As Boolean = False
+
+        edgeXform = GetXFormObj()
+        swLoop = swFace.GetFirstLoop()
+        While Not IsNothing(swLoop)
+            vEdges = swLoop.GetEdges()
+            If Not IsNothing(vEdges) Then
+                For i As Long = 0 To UBound(vEdges)
+                    swEdge = vEdges(i)
+                    swCurve = swEdge.GetCurve
+                    swCurvePData = swEdge.GetCurveParams3
+                    ' Start and end are those of the curve, so arcs and ellipses run from start to
+                    ' end in the curve's own direction whatever the edge's sense.
+                    GetSPEP2(swCurvePData, viewSR, baseSR, cmSp, cmEp)
+                    sp.x = cmSp(0) : sp.y = cmSp(1)
+                    ep.x = cmEp(0) : ep.y = cmEp(1)
+                    iType = GetCurveType2(swCurvePData.CurveType, swCurve)
+                    lEnt = -1
+                    Select Case iType
+                        Case 3001   'line
+                            lEnt = PutLineAn(sp.x, sp.y, ep.x, ep.y, viewSR)
+                        Case 3002   'circle: centre 0-2, axis 3-5, radius 6
+                            vParams = swCurve.CircleParams
+                            GetCP(vParams, viewSR, baseSR, cmCp)
+                            cp.x = cmCp(0) : cp.y = cmCp(1)
+                            ' The curve turns counter-clockwise about its axis, so it runs
+                            ' counter-clockwise on the sheet when the turned axis points out of it.
+                            dAxZ = vParams(3) * edgeXform(2) + vParams(4) * edgeXform(5) + vParams(5) * edgeXform(8)
+                            lEnt = PutArcAn(sp, ep, cp, vParams(6) * 1000, dAxZ > 0, viewSR)
+                        Case 3003   'ellipse: centre 0-2, major radius 3, major axis 4-6, minor radius 7, minor axis 8-10
+                            vParams = swCurve.GetEllipseParams
+                            GetCP(vParams, viewSR, baseSR, cmCp)
+                            cp.x = cmCp(0) : cp.y = cmCp(1)
+                            Dim dMx As Double, dMy As Double
+                            dMx = vParams(4) * edgeXform(0) + vParams(5) * edgeXform(3) + vParams(6) * edgeXform(6)
+                            dMy = vParams(4) * edgeXform(1) + vParams(5) * edgeXform(4) + vParams(6) * edgeXform(7)
+                            ' The ellipse's normal is major axis x minor axis.
+                            dAxZ = (vParams(5) * vParams(10) - vParams(6) * vParams(9)) * edgeXform(2) +
+                                   (vParams(6) * vParams(8) - vParams(4) * vParams(10)) * edgeXform(5) +
+                                   (vParams(4) * vParams(9) - vParams(5) * vParams(8)) * edgeXform(8)
+                            lEnt = PutEllipsesAn(sp, ep, cp, vParams(3) * 1000, vParams(7) * 1000,
+                                                 Math.Atan2(dMy, dMx) * 180 / Math.PI, dAxZ > 0, viewSR)
+                        Case 3005   'B-curve
+                            Dim iDim As Integer, numCPnt As Integer, numKnots As Integer
+                            Dim knArry() As Double = Nothing, pntArry() As Double = Nothing, dwArry() As Double = Nothing
+                            Dim backSpline As Integer
+                            vParams = swCurve.GetBCurveParams(False)
+                            ' Scale 1 keeps the control points at the same scale as the ends
+                            ' from GetSPEP2 and the centres from GetCP.
+                            GetNurbs(vParams, 1, baseSR, iDim, numCPnt, numKnots, knArry, pntArry, dwArry)
+                            ' 7 is a closed spline and 6 an open one, as IsCloseSpline returns.
+                            If (Math.Round(sp.x, 8) = Math.Round(ep.x, 8)) And (Math.Round(sp.y, 8) = Math.Round(ep.y, 8)) Then
+                                backSpline = 7
+                            Else
+                                backSpline = 6
+                            End If
+                            If iDim = 4 Then
+                                lEnt = pDBObj.putNurbs(backSpline, iDim, numKnots, knArry, numCPnt, pntArry, dwArry, 0, 0, 0, 0, 0, 0, 0)
+                            Else
+                                lEnt = pDBObj.putNurbs(backSpline, iDim, numKnots, knArry, numCPnt, pntArry, 0, 0, 0, 0, 0, 0, 0, 0)
+                            End If
+                    End Select
+                    AddBlockArray(vEntArr, lEnt)
+
+                    If bSeed = False And swLoop.IsOuter() Then
+                        If iType = 3001 Then
+                            dHatchPt(0) = (sp.x + ep.x) / 2
+                            dHatchPt(1) = (sp.y + ep.y) / 2
+                        Else
+                            dHatchPt(0) = sp.x
+                            dHatchPt(1) = sp.y
+                        End If
+                        bSeed = True
+                    End If
+                    swCurvePData = Nothing
+                    swCurve = Nothing
+                    swEdge = Nothing
+                Next
+                vEdges = Nothing
+            End If
+            swLoop = swLoop.GetNext()
+        End While
+        vParams = Nothing
+        edgeXform = Nothing
+    End Sub
+
+    ''' <summary>
     ''' Sketch hatches are written first, then face hatches. Each hatch sets the database attributes
     ''' before its boundary and fill are created.
     ''' </summary>

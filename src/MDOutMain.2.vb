@@ -6,7 +6,7 @@ Partial Module MDOutMain
 ''' multiplied by 1000 and offset by viewPos. sNum is ByRef and ends just past this spline's data,
 ''' so the caller can read the next record from there.
 ''' </summary>
-Function PutSplines(viewPos, splArray, ByRef sNum As Integer, numPnts As Long, viewScaleRatio As Double) As Long
+Function PutSplines(viewPos As Object, splArray As Object, ByRef sNum As Integer, numPnts As Long, viewScaleRatio As Double) As Long
 
     Dim vertics() As Double
     Dim verticsCp() As Double
@@ -99,7 +99,7 @@ Function PutSplines(viewPos, splArray, ByRef sNum As Integer, numPnts As Long, v
     Erase verticsCp
 End Function
 
-Sub CreateSplines(viewPos, viewScaleRatio As Double)
+Sub CreateSplines(viewPos As Object, viewScaleRatio As Double)
 
     Dim layIdentiObj
     Dim lySpObj
@@ -149,11 +149,11 @@ Sub CreateSplines(viewPos, viewScaleRatio As Double)
     End If
 End Sub
 
-Function PutPolySplinesSC(viewPos, _
-                          vPolylines, _
+Function PutPolySplinesSC(viewPos As Object, _
+                          vPolylines As Object, _
                           ByRef polyCount As Long, _
                           numPnts As Long, _
-                          ByVal viweBlkObj, _
+                          ByVal viweBlkObj As Object, _
                           viewScaleRatio As Double _
                           ) As Long
 
@@ -257,7 +257,7 @@ Function PutPolySplinesSC(viewPos, _
 End Function
 
 
-Function PutAnnoLeader(ldrObj, ldrStyle As Long, swAnn As Annotation, viewScaleRatio As Double) As Integer
+Function PutAnnoLeader(ldrObj As Object, ldrStyle As Long, swAnn As Annotation, viewScaleRatio As Double) As Integer
 
     Dim numOfPnts As Long
     Dim EndPoint As Point3
@@ -319,7 +319,7 @@ Function PutAnnoLeader(ldrObj, ldrStyle As Long, swAnn As Annotation, viewScaleR
     PutAnnoLeader = dbIndex
 End Function
 
-Function PutArrowHead(arwObj, swAnn As Annotation, viewScaleRatio As Double) As Integer
+Function PutArrowHead(arwObj As Object, swAnn As Annotation, viewScaleRatio As Double) As Integer
 
     Dim gap As Double
     Dim gap1 As Double

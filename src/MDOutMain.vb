@@ -99,6 +99,18 @@ Partial Module MDOutMain
 		End If
 	End Function
 
+	Public Function PutArcAn(ByVal sp As Point3, ByVal ep As Point3, ByVal cp As Point3, ByVal cirRad As Double,
+							 ByVal cwFlag As Boolean, ByVal viewScaleRatio As Double) As Long
+		' Annotation arcs come already in sheet millimetres, so they are written as given, with no
+		' view offset or scaling. As in PutArcSC, a start and end that match to 8 decimals give a
+		' full circle.
+		If (Math.Round(sp.x, 8) = Math.Round(ep.x, 8)) And (Math.Round(sp.y, 8) = Math.Round(ep.y, 8)) Then
+			PutArcAn = pDBObj.putCircle(cp.x, cp.y, cirRad)
+		Else
+			PutArcAn = pDBObj.putArc(cp.x, cp.y, sp.x, sp.y, ep.x, ep.y, cirRad, cwFlag)
+		End If
+	End Function
+
 
 	Public Sub CreateArcs(viewPos As Object, viewScaleRatio As Double)
 		Dim lpCnt As Integer = 0

@@ -6,7 +6,7 @@ Imports SolidWorks.Interop.swdocumentmgr
 Imports VB = Microsoft.VisualBasic
 
 Partial Module MDOutMain
-    Function CreateText(ByVal swAnn As SolidWorks.Interop.sldworks.Annotation, ByVal swTextFormat As SolidWorks.Interop.sldworks.TextFormat, ByVal sText As String, ByVal tCp() As Double, ByVal tJust As Integer, ByVal viewScaleRatio As Double, ByVal blkObj) As Long
+    Function CreateText(ByVal swAnn As SolidWorks.Interop.sldworks.Annotation, ByVal swTextFormat As SolidWorks.Interop.sldworks.TextFormat, ByVal sText As String, ByVal tCp() As Double, ByVal tJust As Integer, ByVal viewScaleRatio As Double, ByVal blkObj As Object) As Long
         Dim tChrH As Double
         Dim tChrW As Double
         Dim tSpacing As Double
@@ -76,7 +76,7 @@ Partial Module MDOutMain
     End Function
 
     Function CreateAnnoText(ByVal swNote As SolidWorks.Interop.sldworks.Note, ByVal viewScaleRatio As Double, _
-                            ByVal blkObj) As Long
+                            ByVal blkObj As Object) As Long
         Dim swAnn As SolidWorks.Interop.sldworks.Annotation = Nothing
         Dim swTextFormat As SolidWorks.Interop.sldworks.TextFormat = Nothing
         Dim tcP = Nothing
@@ -155,7 +155,7 @@ Partial Module MDOutMain
 
 
     Sub PutLText(ByVal swNote As SolidWorks.Interop.sldworks.Note, ByVal viewScaleRatio As Double, _
-                 ByVal blkObj)
+                 ByVal blkObj As Object)
         Dim swAnn As SolidWorks.Interop.sldworks.Annotation = Nothing
         Dim mText As String
         Dim lLeaderCount As Long

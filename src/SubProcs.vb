@@ -9,8 +9,8 @@ Module SubProcs
     Public Declare Function SetForegroundWindow Lib "user32.dll" _
         (ByVal hwnd As Integer) As Integer
     Public Declare Function FindWindow Lib "user32.dll" Alias "FindWindow" _
-        (ByVal strClassName As String, _
-         ByVal strWindowName As String) As Integer
+        (<MarshalAs(UnmanagedType.LPStr)> ByVal strClassName As String, _
+         <MarshalAs(UnmanagedType.LPStr)> ByVal strWindowName As String) As Integer
 #End Region
 
 #Region "File & Directory Make"
@@ -40,10 +40,10 @@ Module SubProcs
         Dim sTemp As String
         Dim sTemp1 As String
 
-        sDrive = Environment.GetEnvironmentVariable("SYSTEMDRIVE")  'c:=systemdrive
+        sDrive = System.Environment.GetEnvironmentVariable("SYSTEMDRIVE")  'c:=systemdrive
         sTemp1 = swAppObj.GetExecutablePath     'c:\solidworks\
         stmpPath = System.IO.Path.GetTempPath()
-        sTemp = Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData)
+        sTemp = System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData)
         If sTemp <> "" Then
             Dim sTemp2 As String
             ' "Application Data" is 16 characters. The old-style folder "...\Local

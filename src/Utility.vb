@@ -52,6 +52,27 @@ Module Utility
         Public layerOverride As Long
     End Structure
 
+    ''' <summary>
+    ''' Dimension kinds, with the values of SolidWorks' swDimensionType_e (DisplayDimension.Type2).
+    ''' </summary>
+    Public Enum MD3DIMTYPE
+        MD3_ORDERDIM = 1
+        MD3_LINEARDIM = 2
+        MD3_ANGLEDIM = 3
+        MD3_ARCDIM = 4
+        MD3_RADDIM = 5
+        MD3_DIAMDIM = 6
+        MD3_CMFDIM = 10
+    End Enum
+
+    ''' <summary>
+    ''' Layer mode of a conversion (the vwFlag of progOut and drawOut): 0 converts all views, and only
+    ''' then are assembly layers made.
+    ''' </summary>
+    Public Enum swViewLayerEnum
+        swViewLayerAll = 0
+    End Enum
+
 #End Region
 
 #Region "Public Variables & Objects"
@@ -128,6 +149,7 @@ Module Utility
     Public Const ENT_DEBUG As Long = 0
     Public Const DIM_ALGN As Long = 1
     Public Const CHK_ENT_ATTR As Long = 0
+    Public Const NULL_VAL As Long = -1      '空きブロック番号
 
     ''' <summary>
     ''' These six values are distinct, 0 through 5. Keep any new one unique, because a value shared
