@@ -959,10 +959,12 @@ Partial Public Class MD3DOutMAddIn
         ' "PopupEnable" and "FlyoutCallback". Those methods must stay public and keep their names.
         iSwApp.SetAddinCallbackInfo2(0, Me, addinID)
         iCmdMgr = iSwApp.GetCommandManager(Cookie)
+        AddCommandMgr()
         SwEventPtr = iSwApp
         ' openDocs must exist before AttachEventHandlers, which fills it.
         openDocs = New Hashtable()
         AttachEventHandlers()
+        AddPMP()
         setTaskPane()
         Return True
     End Function
@@ -970,6 +972,8 @@ Partial Public Class MD3DOutMAddIn
     Public Function DisconnectFromSW() As Boolean Implements SolidWorks.Interop.swpublished.SwAddin.DisconnectFromSW
 
         delTaskPane()
+        RemoveCommandMgr()
+        RemovePMP()
         DetachEventHandlers()
         ' Both references are released and cleared before the collections, so no managed wrapper
         ' keeps them alive.

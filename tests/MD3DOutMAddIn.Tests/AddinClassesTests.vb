@@ -15,7 +15,7 @@ Public Class AddinClassesTests
     <Fact>
     Public Sub OpenedAndNewDocumentsGetHandlersUntilTheyClose()
         Dim sw As New SldWorks()
-        Dim addin As New MD3DOutMAddIn()
+        Dim addin As New MD3DOutMAddIn.MD3DOutMAddIn()
         addin.ConnectToSW(sw, 1)
 
         Dim drawing = OpenDrawing(sw, "handled")
@@ -32,7 +32,7 @@ Public Class AddinClassesTests
     <Fact>
     Public Sub DisconnectFromSWLeavesDocumentsOpenedAfterwardsUnhandled()
         Dim sw As New SldWorks()
-        Dim addin As New MD3DOutMAddIn()
+        Dim addin As New MD3DOutMAddIn.MD3DOutMAddIn()
         addin.ConnectToSW(sw, 1)
         OpenDrawing(sw, "before")
 
@@ -45,7 +45,7 @@ Public Class AddinClassesTests
     <Fact>
     Public Sub PageButtonsToggleTheTextBoxes()
         Dim sw As New SldWorks()
-        Dim addin As New MD3DOutMAddIn()
+        Dim addin As New MD3DOutMAddIn.MD3DOutMAddIn()
         addin.ConnectToSW(sw, 1)
         addin.AddPMP()
         addin.ShowPMP()
