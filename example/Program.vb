@@ -52,6 +52,7 @@ Module Program
         Select Case job
             Case "load"
             Case "run"
+                AnswerMessageBoxes()
                 Console.WriteLine("== " & rest(0) & " -> " & If(sw.RunCallback(rest(0)), "(done)").ToString())
             Case "pmp"
                 sw.RunCallback("ShowPMP")
@@ -68,13 +69,11 @@ Module Program
                 Application.DoEvents()
                 Console.WriteLine("== task pane on screen: " & form.Visible & ", " & form.Controls.Count & " controls")
                 For Each c In AllControls(form).OfType(Of LinkLabel)()
-                    Console.WriteLine("click " & c.Name)
-                    GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {New LinkLabelLinkClickedEventArgs(c.Links(0))})
+                    Click(c, GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic), New LinkLabelLinkClickedEventArgs(c.Links(0)))
                     Console.WriteLine(c.Name & " visited: " & c.LinkVisited)
                 Next
                 For Each c In AllControls(form).OfType(Of PictureBox)()
-                    Console.WriteLine("click " & c.Name)
-                    GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty})
+                    Click(c, GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic), EventArgs.Empty)
                 Next
                 Threading.Thread.Sleep(500)
             Case "open"
@@ -133,6 +132,30 @@ Module Program
         For Each t In sw.TaskpaneViews
             Console.WriteLine("task pane """ & t.Name & """ showing " & If(t.Control Is Nothing, "nothing", t.Control.GetType().Name))
         Next
+    End Sub
+
+    ''' <summary>Clicks a control as a user would; a failure of its handler is printed.</summary>
+    Sub Click(c As Control, handler As Reflection.MethodInfo, e As EventArgs)
+        Console.WriteLine("click " & c.Name)
+        Try
+            handler.Invoke(c, {e})
+        Catch ex As Reflection.TargetInvocationException
+            Console.WriteLine("  " & ex.InnerException.GetType().Name & ": " & ex.InnerException.Message)
+        End Try
+    End Sub
+
+    ''' <summary>A user who answers each message box: prints its text and presses its button.</summary>
+    Sub AnswerMessageBoxes()
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                       ' Mono's message box draws its text itself and keeps it in this field.
+                                       Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                                       Console.WriteLine("message box: " & If(text Is Nothing, f.Text, text.GetValue(f)))
+                                       f.Close()
+                                   Next
+                               End Sub
+        timer.Start()
     End Sub
 
     Sub PrintPage(page As PropertyManagerPage2)

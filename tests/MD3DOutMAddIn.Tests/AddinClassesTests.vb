@@ -47,8 +47,7 @@ Public Class AddinClassesTests
         Dim sw As New SldWorks()
         Dim addin As New MD3DOutMAddIn.MD3DOutMAddIn()
         addin.ConnectToSW(sw, 1)
-        addin.AddPMP()
-        addin.ShowPMP()
+        sw.RunCallback("ShowPMP")
 
         Dim page = sw.ShownPropertyManagerPage
         Dim texts = page.Controls.OfType(Of PropertyManagerPageTextbox)().ToList()

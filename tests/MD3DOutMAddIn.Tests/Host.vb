@@ -1,0 +1,37 @@
+Imports System.IO
+Imports DraftingApp
+Imports SolidWorks.Interop.sldworks
+Imports Xunit
+
+' The tests share the stand-ins' running state (one SolidWorks log, one drafting application, one temp
+' folder), so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>Does the host's part for a test, as the example host does: loads the add-in into a new
+''' SolidWorks and puts the input files where SolidWorks writes them.</summary>
+Public Module Host
+    ''' <summary>The folder where GetDrawName looks for the host's files.</summary>
+    Public ReadOnly TempFolder As String = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData), "Temp")
+
+    ''' <summary>A sample of example/, by its path below that folder.</summary>
+    Public Function Sample(name As String) As String
+        Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "example", name))
+    End Function
+
+    ''' <summary>A fresh drafting application and SolidWorks, with the add-in loaded; the input files
+    ''' (samples of example/) replace whatever an earlier test left in the temp folder.</summary>
+    Public Function Load(ByRef addin As MD3DOutMAddIn.MD3DOutMAddIn, ParamArray inputs() As String) As SldWorks
+        DraftApplication.Reset()
+        Directory.CreateDirectory(TempFolder)
+        For Each name In {"tempdraw.slddrw", "tempsect.slddrw", "tempmdout.slddrw", "mdoutopt.ini", "drawlist.ini"}
+            File.Delete(Path.Combine(TempFolder, name))
+        Next
+        For Each f In inputs
+            File.Copy(Sample(f), Path.Combine(TempFolder, Path.GetFileName(f)), True)
+        Next
+        Dim sw As New SldWorks()
+        addin = New MD3DOutMAddIn.MD3DOutMAddIn()
+        addin.ConnectToSW(sw, 1)
+        Return sw
+    End Function
+End Module
