@@ -51,7 +51,15 @@ Public MustInherit Class DocumentEventHandler
         userAddin.DetachModelEventHandler(document)
     End Sub
 
+    ''' <summary>The document's model views (windows) that this handler is connected to.</summary>
+    Public ReadOnly ModelViews As New List(Of ModelView)
+
     Public Sub ConnectModelViews()
+        Dim view As ModelView = document.GetFirstModelView()
+        Do While view IsNot Nothing
+            If Not ModelViews.Contains(view) Then ModelViews.Add(view)
+            view = view.GetNext()
+        Loop
     End Sub
 
     ''' <summary>DestroyNotify2 of any kind of document: the document is closing.</summary>

@@ -95,6 +95,7 @@ Namespace SolidWorks.Interop.sldworks
 
         Private Sub Open(doc As ModelDoc2)
             doc.App = Me
+            If doc.GetFirstModelView() Is Nothing Then doc.AddKid(New ModelView With {.TypeName = "ModelView"})
             Documents.Add(doc)
             ActiveDoc = doc
             RaiseEvent ActiveDocChangeNotify()

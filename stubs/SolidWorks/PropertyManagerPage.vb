@@ -2,7 +2,7 @@
 ' and is not rebuilt here). An add-in builds its page with SldWorks.CreatePropertyManagerPage, its group
 ' boxes and controls; Show2 puts the page in the application's PropertyManager (ShownPropertyManagerPage),
 ' and PressButton presses one of its buttons, which SolidWorks reports to the page's handler through
-' OnButtonPress. The document kinds raise DestroyNotify2 when SolidWorks closes them (NotifyClosed).
+' OnButtonPress. The document kinds raise DestroyNotify2 when SolidWorks closes them (NotifyClosed); a document is shown in ModelViews.
 ' The event delegates carry the names of the SolidWorks interop's, as Subs (a Visual Basic event cannot
 ' return a value).
 Imports System.Collections.Generic
@@ -169,6 +169,19 @@ Namespace SolidWorks.Interop.sldworks
         ''' </summary>
         Public Overridable Sub NotifyClosed()
         End Sub
+
+        Public Function GetFirstModelView() As ModelView
+            Return FirstKid(Of ModelView)()
+        End Function
+    End Class
+
+    ''' <summary>A window showing a document; SolidWorks opens every document in one.</summary>
+    Partial Public Class ModelView
+        Inherits SwObject
+
+        Public Function GetNext() As ModelView
+            Return NextSibling()
+        End Function
     End Class
 
     Partial Public Class PartDoc

@@ -30,6 +30,20 @@ Public Class AddinClassesTests
     End Sub
 
     <Fact>
+    Public Sub RescanConnectsTheViewsOfADocumentAlreadyHandled()
+        Dim sw As New SldWorks()
+        Dim addin As New MD3DOutMAddIn.MD3DOutMAddIn()
+        addin.ConnectToSW(sw, 1)
+        Dim part As ModelDoc2 = sw.NewDocument("part.prtdot", 0, 0, 0)
+        Dim handler As DocumentEventHandler = addin.OpenDocumentsTable(part)
+        Assert.Empty(handler.ModelViews)
+
+        sw.NewDocument("other.prtdot", 0, 0, 0)
+        Assert.Same(part.GetFirstModelView(), Assert.Single(handler.ModelViews))
+        addin.DisconnectFromSW()
+    End Sub
+
+    <Fact>
     Public Sub DisconnectFromSWLeavesDocumentsOpenedAfterwardsUnhandled()
         Dim sw As New SldWorks()
         Dim addin As New MD3DOutMAddIn.MD3DOutMAddIn()
