@@ -92,6 +92,9 @@ Module Program
                 ' The real host saves its temp files in the user's temp folder (GetDrawName).
                 Dim temp = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData), "Temp")
                 Directory.CreateDirectory(temp)
+                For Each name In {"tempdraw.slddrw", "tempsect.slddrw", "tempmdout.slddrw", "mdoutopt.ini", "drawlist.ini"}
+                    File.Delete(Path.Combine(temp, name))
+                Next
                 For Each f In rest
                     File.Copy(f, Path.Combine(temp, Path.GetFileName(f)), True)
                 Next

@@ -32,8 +32,8 @@ Module blockEnts
                 ' PutDbAttr runs before each put call; keep that order so each entity is created
                 ' with its own record's attributes.
                 PutDbAttr(ea1)
-                ' Only x and y are passed, so the Z value of each point is dropped.
-                ptrBlkEnt = PutLineAn(startPt.x, startPt.y, endPt.x, endPt.y, viewScaleRatio)
+                ' Placed at the instance position, as the arcs are; the Z value of each point is dropped.
+                ptrBlkEnt = PutLineSC(startPt, endPt, insPos, 1)
                 AddBlockArray(blkObj, ptrBlkEnt)
 
             Next i

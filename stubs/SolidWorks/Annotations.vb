@@ -867,8 +867,9 @@ Namespace SolidWorks.Interop.sldworks
             Return CStr(If(V("GetText"), ""))
         End Function
 
+        ' A note's text items count from 1 (GetTextAtIndex, GetTextJustificationAtIndex, GetTextPositionAtIndex).
         Public Function GetTextAtIndex(index As Integer) As String
-            Return CStr(If(VAt("GetTextAtIndex", index), ""))
+            Return CStr(If(VAt("GetTextAtIndex", index - 1), ""))
         End Function
 
         Public Function GetTextCount() As Integer
@@ -880,7 +881,7 @@ Namespace SolidWorks.Interop.sldworks
         End Function
 
         Public Function GetTextJustificationAtIndex(index As Integer) As Integer
-            Return VAt("GetTextJustificationAtIndex", index)
+            Return VAt("GetTextJustificationAtIndex", index - 1)
         End Function
 
         Public Function GetTextPoint2() As Object
@@ -888,7 +889,7 @@ Namespace SolidWorks.Interop.sldworks
         End Function
 
         Public Function GetTextPositionAtIndex(index As Integer) As Object
-            Return VAt("GetTextPositionAtIndex", index)
+            Return VAt("GetTextPositionAtIndex", index - 1)
         End Function
 
         Public Function IsBomBalloon() As Boolean

@@ -575,13 +575,27 @@ Namespace SolidWorks.Interop.sldworks
             Return NextSibling()
         End Function
 
+        ''' <summary>The view's edges as held, else those of its shown components (ShownParts), one after another.</summary>
         Public Function GetPolyLinesAndCurves(crossHatchOption As Object) As Object
-            Return V("GetPolyLinesAndCurves")
+            Dim parts = ShownParts()
+            If parts.Count = 0 OrElse Values.ContainsKey("GetPolyLinesAndCurves") Then Return V("GetPolyLinesAndCurves")
+            Return parts.SelectMany(Function(c) DirectCast(c.V("GetPolyLinesAndCurves"), Object())).ToArray()
         End Function
 
         Public Function GetPolyLinesAndCurvesCount(CrossHatchOption As Short, ByRef PointCount As Integer) As Integer
-            PointCount = V("GetPolyLinesAndCurvesCount.PointCount")
-            Return V("GetPolyLinesAndCurvesCount")
+            Dim parts = ShownParts()
+            If parts.Count = 0 OrElse Values.ContainsKey("GetPolyLinesAndCurvesCount") Then
+                PointCount = V("GetPolyLinesAndCurvesCount.PointCount")
+                Return V("GetPolyLinesAndCurvesCount")
+            End If
+            PointCount = parts.Sum(Function(c) CInt(c.V("GetPolyLinesAndCurvesCount.PointCount")))
+            Return parts.Sum(Function(c) CInt(c.V("GetPolyLinesAndCurvesCount")))
+        End Function
+
+        ''' <summary>The components below the view (drawing components, or the referenced assembly's tree) that hold
+        ''' edges of their own and are shown (Visible = swComponentVisible): hidden ones give no edges, as in SolidWorks.</summary>
+        Private Function ShownParts() As List(Of Component2)
+            Return Descendants(Me).OfType(Of Component2)().Where(Function(c) c.Values.ContainsKey("GetPolyLinesAndCurves") AndAlso c.Visible = 1).ToList()
         End Function
 
         Public Function GetReferencedModelName() As String

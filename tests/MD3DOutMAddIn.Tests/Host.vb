@@ -15,7 +15,11 @@ Public Module Host
 
     ''' <summary>A sample of example/, by its path below that folder.</summary>
     Public Function Sample(name As String) As String
-        Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "example", name))
+        Dim dir = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(dir, "example", "progOut"))
+            dir = Path.GetDirectoryName(dir.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Path.Combine(dir, "example", name)
     End Function
 
     ''' <summary>A fresh drafting application and SolidWorks, with the add-in loaded; the input files

@@ -1,0 +1,147 @@
+Imports DraftingApp
+Imports SolidWorks.Interop.sldworks
+Imports Xunit
+
+''' <summary>drawOut on the samples of example/drawOut (and progOut's per-part option on example/progOut-parts),
+''' as the example host runs them.</summary>
+Public Class DrawOutTests
+
+    Private Shared Sub AssertPoints(expected() As Double, e As DraftEntity)
+        Assert.Equal(expected, e.Points.Select(Function(p) Math.Round(p, 6)).ToArray())
+    End Sub
+
+    Private Shared Function Ents(doc As DraftDocument, kind As String) As List(Of DraftEntity)
+        Return doc.DB.Entities.Where(Function(e) e.Kind = kind AndAlso Not e.Deleted).ToList()
+    End Function
+
+    <Fact>
+    Public Sub DrawOut_WritesTheSheetSketchHatchBlockAndModelViewIntoANewDocument()
+        Dim addin As MD3DOutMAddIn.MD3DOutMAddIn = Nothing
+        Host.Load(addin, "drawOut/tempmdout.slddrw")
+        addin.drawOut()
+
+        Dim doc = Assert.Single(DraftApplication.Documents)
+        Dim lines = Ents(doc, "Line")
+        ' Sketch lines at the sheet origin, then the border line of GetLines4 past the sketch's two.
+        AssertPoints({20, 20, 120, 20}, lines(0))
+        AssertPoints({120, 20, 120, 60}, lines(1))
+        AssertPoints({10, 10, 270, 10}, lines(2))
+        Dim arcs = Ents(doc, "Arc")
+        AssertPoints({200, 50, 220, 50, 200, 70}, arcs(0))
+        Assert.Equal({"20", "True"}, arcs(0).Values)
+        ' The hatch: four boundary lines of the 30 x 20 square and a fill seeded mid first edge.
+        Dim fill = Assert.Single(Ents(doc, "Fill"))
+        AssertPoints({45, 30}, fill)
+        Assert.Equal({"0", "0"}, fill.Values)
+        Dim edges = fill.Members.Select(Function(m) doc.DB.Entities(m)).ToList()
+        Assert.Equal({"Line", "Line", "Line", "Line"}, edges.Select(Function(e) e.Kind))
+        AssertPoints({30, 30, 60, 30}, edges(0))
+        AssertPoints({30, 50, 30, 30}, edges(3))
+        ' The block: a cross and a circle at the instance position (150, 100).
+        Dim blk = Assert.Single(Ents(doc, "Block"))
+        AssertPoints({150, 100}, blk)
+        Assert.Equal("Mark-1", blk.Values(0))
+        Dim parts = blk.Members.Select(Function(m) doc.DB.Entities(m)).ToList()
+        AssertPoints({145, 100, 155, 100}, parts(0))
+        AssertPoints({150, 95, 150, 105}, parts(1))
+        Assert.Equal("Circle", parts(2).Kind)
+        AssertPoints({150, 100}, parts(2))
+        Assert.Equal("4", parts(2).Values(0))
+        ' The model view at (100, 120), scale 1:2: two edges and a half circle.
+        AssertPoints({100, 120, 150, 120}, lines(lines.Count - 2))
+        AssertPoints({150, 120, 150, 140}, lines(lines.Count - 1))
+        AssertPoints({125, 140, 150, 140, 100, 140}, arcs(1))
+        Assert.Equal("25", arcs(1).Values(0))
+        ' Everything at the top level is tagged as converted.
+        Assert.All(doc.DB.Entities.Where(Function(e) e.Owner < 0), Sub(e) Assert.Equal("1", e.Props("M-Draf3D")))
+        addin.DisconnectFromSW()
+    End Sub
+
+    <Fact>
+    Public Sub DrawOut_WithMerge_AppendsThroughTheWorkDBAndSelectsWhatItTagged()
+        Dim addin As MD3DOutMAddIn.MD3DOutMAddIn = Nothing
+        Host.Load(addin, "drawOut/tempmdout.slddrw", "drawOut/merge/mdoutopt.ini")
+        Call New DraftApplication().OpenFile(Host.Sample("drawOut/merge/frame.mdg"))
+        addin.drawOut()
+
+        Dim doc = Assert.Single(DraftApplication.Documents)
+        Assert.Empty(doc.WorkDB.Entities)
+        ' The frame's three entities stay as they were, untagged and not selected.
+        Dim frame = doc.DB.Entities.Take(3).ToList()
+        Assert.Equal({"Line", "Line", "Text"}, frame.Select(Function(e) e.Kind))
+        AssertPoints({0, 0, 297, 0}, frame(0))
+        Assert.All(frame, Sub(e) Assert.Empty(e.Props))
+        ' The drawing follows: tagged M-Draf3D, its M-Draf3DAp tag used to select it and then removed.
+        Dim added = doc.DB.Entities.Skip(3).Where(Function(e) e.Owner < 0).ToList()
+        Assert.Equal(13, added.Count)
+        Assert.All(added, Sub(e)
+                              Assert.Equal("1", e.Props("M-Draf3D"))
+                              Assert.False(e.Props.ContainsKey("M-Draf3DAp"))
+                          End Sub)
+        Assert.Equal(added.Select(Function(e) e.Index), doc.DB.Selection())
+        Dim l1 = doc.DB.Entities(3)
+        Assert.Equal(100, l1.Points(2) - l1.Points(0), 6)
+        Assert.Equal(l1.Points(1), l1.Points(3), 6)
+        Assert.Contains("ReDrawAll", doc.Commands)
+        addin.DisconnectFromSW()
+    End Sub
+
+    <Fact>
+    Public Sub DrawOut_WithSelectionOnly_WritesJustTheSelectedSketchSegments()
+        Dim addin As MD3DOutMAddIn.MD3DOutMAddIn = Nothing
+        Host.Load(addin, "drawOut/tempmdout.slddrw", "drawOut/selected/mdoutopt.ini")
+        addin.drawOut()
+
+        Dim doc = Assert.Single(DraftApplication.Documents)
+        Assert.Equal({"Line", "Arc", "Line"}, doc.DB.Entities.Select(Function(e) e.Kind))
+        AssertPoints({120, 20, 120, 60}, doc.DB.Entities(0))
+        AssertPoints({200, 50, 220, 50, 200, 70}, doc.DB.Entities(1))
+        ' The line of the model view: its view offset (100, 120) / 0.5, and red from its sketch's list.
+        AssertPoints({200, 260, 300, 260}, doc.DB.Entities(2))
+        Assert.Equal("2", doc.DB.Entities(2).Attr("Color"))
+        addin.DisconnectFromSW()
+    End Sub
+
+    <Fact>
+    Public Sub DrawOut_PerPart_OutputsEachDrawingComponentAlone()
+        Dim addin As MD3DOutMAddIn.MD3DOutMAddIn = Nothing
+        Host.Load(addin, "drawOut/parts/tempmdout.slddrw", "drawOut/parts/mdoutopt.ini")
+        Dim start = SldWorks.Log.Count
+        addin.drawOut()
+
+        Dim doc = Assert.Single(DraftApplication.Documents)
+        Dim lines = Ents(doc, "Line")
+        Assert.Equal(3, lines.Count)
+        AssertPoints({50, 50, 150, 50}, lines(0))
+        AssertPoints({150, 50, 150, 70}, lines(1))
+        AssertPoints({70, 70, 70, 100}, lines(2))
+        ' A layer per part name, and each part hidden, then shown alone for its output.
+        Assert.Contains("3D-Base", doc.DB.LayerComments.Values)
+        Assert.Contains("3D-Jaw", doc.DB.LayerComments.Values)
+        Dim asked = SldWorks.Log.Skip(start).Where(Function(s) s.StartsWith("HideComponent2") OrElse s.StartsWith("ShowComponent2")).ToList()
+        Assert.Equal({"HideComponent2 Base-1", "HideComponent2 Jaw-1", "ShowComponent2 Base-1", "HideComponent2 Base-1", "ShowComponent2 Jaw-1", "HideComponent2 Jaw-1"}, asked)
+        addin.DisconnectFromSW()
+    End Sub
+
+    <Fact>
+    Public Sub ProgOut_PerPart_OutputsEachTreeComponentAlone()
+        Dim addin As MD3DOutMAddIn.MD3DOutMAddIn = Nothing
+        Host.Load(addin, "progOut-parts/tempdraw.slddrw", "progOut-parts/mdoutopt.ini")
+        Dim start = SldWorks.Log.Count
+        addin.progOut()
+
+        Dim doc = Assert.Single(DraftApplication.Documents)
+        Dim lines = Ents(doc, "Line")
+        Assert.Equal(3, lines.Count)
+        AssertPoints({50, 50, 150, 50}, lines(0))
+        AssertPoints({150, 50, 150, 70}, lines(1))
+        AssertPoints({70, 70, 70, 100}, lines(2))
+        ' Two outputs of the view: the base's two edges, then the jaw's one.
+        Dim passes = SldWorks.Log.Skip(start).Where(Function(s) s.Contains("(") AndAlso s.StartsWith("ProgressBar.UpdateTitle")).ToList()
+        Assert.Equal(2, passes.Count)
+        Assert.EndsWith("(2/2)...", passes(0))
+        Assert.EndsWith("(1/1)...", passes(1))
+        addin.DisconnectFromSW()
+    End Sub
+
+End Class
