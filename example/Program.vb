@@ -5,9 +5,10 @@
 ' Example [options] JOB [INPUT FILE ...]
 '   JOB: progOut, mulProgOut, sectOut, drawOut, drawOutDxf, runMDraf (the add-in's jobs);
 '        load (load and unload only); run NAME (a command, flyout or popup item by its callback name,
-'        as a click in SolidWorks); pmp (ShowPMP, then both buttons of the page); taskpane (clicks the
-'        two links and the two pictures); open FILE (open a drawing in SolidWorks, then close it);
-'        register (RegisterFunction, then UnregisterFunction)
+'        as a click in SolidWorks); pmp (ShowPMP, then both buttons of the page); taskpane [PNG] (saves
+'        the screen where the pane is shown, then clicks the two links and the two pictures);
+'        open FILE (open a drawing in SolidWorks, then close it); register (RegisterFunction, then
+'        UnregisterFunction)
 '   options: --active FILE   a drawing open and active in SolidWorks before the job
 '            --doc FILE      a drafting document (saved by SavePic) open before the job
 '            --pref N=TEXT   SolidWorks user preference string N (6 templates folder, 8 part template)
@@ -68,6 +69,16 @@ Module Program
                 Dim form = CType(sw.TaskpaneViews(0).Control, Form)
                 Application.DoEvents()
                 Console.WriteLine("== task pane on screen: " & form.Visible & ", " & form.Controls.Count & " controls")
+                If rest.Length > 0 Then
+                    ' A look at the screen where the pane is shown, saved as PNG.
+                    Using shot As New Drawing.Bitmap(form.Width, form.Height)
+                        Using g = Drawing.Graphics.FromImage(shot)
+                            g.CopyFromScreen(form.Location, Drawing.Point.Empty, form.Size)
+                        End Using
+                        shot.Save(rest(0), Drawing.Imaging.ImageFormat.Png)
+                    End Using
+                    Console.WriteLine("screen saved to " & rest(0))
+                End If
                 For Each c In AllControls(form).OfType(Of LinkLabel)()
                     Click(c, GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic), New LinkLabelLinkClickedEventArgs(c.Links(0)))
                     Console.WriteLine(c.Name & " visited: " & c.LinkVisited)
@@ -173,8 +184,8 @@ Module Program
 
     Sub PrintKeys()
         Dim guid = "{" & GetType(MD3DOutMAddIn.MD3DOutMAddIn).GUID.ToString() & "}"
-        For Each k In {Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\M-Draf3DPremium\Addins\" & guid),
-                       Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\M-Draf3DPremium\AddInsStartup\" & guid)}
+        For Each k In {Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\" & MD3DOutMAddIn.MD3DOutMAddIn.progRegName & "\Addins\" & guid),
+                       Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MD3DOutMAddIn.MD3DOutMAddIn.progRegName & "\AddInsStartup\" & guid)}
             If k Is Nothing Then Continue For
             Console.WriteLine("  " & k.Name & ": " & String.Join(", ", k.GetValueNames().Select(Function(n) If(n = "", "(default)", n) & "=" & k.GetValue(n).ToString())))
         Next

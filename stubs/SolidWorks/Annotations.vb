@@ -4,6 +4,98 @@ Imports System.Collections.Generic
 
 Namespace SolidWorks.Interop.sldworks
 
+    ''' <summary>An annotation object of a view: its Annotation kid, and the next object of its kind in the view.</summary>
+    Public MustInherit Class AnnotationObject(Of T As SwObject)
+        Inherits SwObject
+
+        Public Function GetAnnotation() As Annotation
+            Return FirstKid(Of Annotation)()
+        End Function
+
+        Public Function GetNext() As T
+            Return NextSibling()
+        End Function
+    End Class
+
+    ''' <summary>The counted arcs, arrow heads, lines and texts an annotation is drawn with (DisplayData and the symbols).</summary>
+    Public MustInherit Class AnnotationGraphics
+        Inherits SwObject
+
+        Public Function GetArcCount() As Integer
+            Return V("GetArcCount")
+        End Function
+
+        Public Function GetArrowHeadCount() As Integer
+            Return V("GetArrowHeadCount")
+        End Function
+
+        Public Function GetLineCount() As Integer
+            Return V("GetLineCount")
+        End Function
+
+        Public Function GetTextAngleAtIndex(index As Integer) As Double
+            Return VAt("GetTextAngleAtIndex", index)
+        End Function
+
+        Public Function GetTextAtIndex(index As Integer) As String
+            Return CStr(If(VAt("GetTextAtIndex", index), ""))
+        End Function
+
+        Public Function GetTextCount() As Integer
+            Return V("GetTextCount")
+        End Function
+
+        Public Function GetTextHeightAtIndex(index As Integer) As Double
+            Return VAt("GetTextHeightAtIndex", index)
+        End Function
+
+        Public Function GetTextInvertAtIndex(index As Integer) As Boolean
+            Return VAt("GetTextInvertAtIndex", index)
+        End Function
+
+        Public Function GetTextPositionAtIndex(index As Integer) As Object
+            Return VAt("GetTextPositionAtIndex", index)
+        End Function
+
+        Public Function GetTextRefPositionAtIndex(index As Integer) As Integer
+            Return VAt("GetTextRefPositionAtIndex", index)
+        End Function
+    End Class
+
+    ''' <summary>A symbol annotation of a view (datum tag, datum target, Gtol, surface finish, weld): its graphics with
+    ''' the arcs, arrow heads, lines and triangles by index, its Annotation kid and the next symbol of its kind.</summary>
+    Public MustInherit Class AnnotationSymbol(Of T As SwObject)
+        Inherits AnnotationGraphics
+
+        Public Function GetAnnotation() As Annotation
+            Return FirstKid(Of Annotation)()
+        End Function
+
+        Public Function GetArcAtIndex(index As Integer) As Object
+            Return VAt("GetArcAtIndex", index)
+        End Function
+
+        Public Function GetArrowHeadAtIndex(index As Integer) As Object
+            Return VAt("GetArrowHeadAtIndex", index)
+        End Function
+
+        Public Function GetLineAtIndex(index As Integer) As Object
+            Return VAt("GetLineAtIndex", index)
+        End Function
+
+        Public Function GetNext() As T
+            Return NextSibling()
+        End Function
+
+        Public Function GetTriangleAtIndex(index As Integer) As Object
+            Return VAt("GetTriangleAtIndex", index)
+        End Function
+
+        Public Function GetTriangleCount() As Integer
+            Return V("GetTriangleCount")
+        End Function
+    End Class
+
     Partial Public Class Annotation
         Inherits SwObject
 
@@ -73,18 +165,10 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class CThread
-        Inherits SwObject
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
+        Inherits AnnotationObject(Of CThread)
 
         Public Function GetDisplayData() As DisplayData
             Return FirstKid(Of DisplayData)()
-        End Function
-
-        Public Function GetNext() As CThread
-            Return NextSibling()
         End Function
 
         Public ReadOnly Property ThreadCallout As Object
@@ -95,21 +179,13 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class CenterMark
-        Inherits SwObject
+        Inherits AnnotationObject(Of CenterMark)
 
         Public ReadOnly Property ConnectionLines As Boolean
             Get
                 Return V("ConnectionLines")
             End Get
         End Property
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
-
-        Public Function GetNext() As CenterMark
-            Return NextSibling()
-        End Function
 
         Public ReadOnly Property Style As Integer
             Get
@@ -119,18 +195,10 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class DatumOrigin
-        Inherits SwObject
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
+        Inherits AnnotationObject(Of DatumOrigin)
 
         Public Function GetAxisPoints2() As Object
             Return V("GetAxisPoints2")
-        End Function
-
-        Public Function GetNext() As DatumOrigin
-            Return NextSibling()
         End Function
 
         Public ReadOnly Property Table As Object
@@ -153,7 +221,7 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class DatumTag
-        Inherits SwObject
+        Inherits AnnotationSymbol(Of DatumTag)
 
         Public ReadOnly Property FilledTriangle As Boolean
             Get
@@ -167,80 +235,12 @@ Namespace SolidWorks.Interop.sldworks
             End Get
         End Property
 
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
-
-        Public Function GetArcAtIndex(index As Integer) As Object
-            Return VAt("GetArcAtIndex", index)
-        End Function
-
-        Public Function GetArcCount() As Integer
-            Return V("GetArcCount")
-        End Function
-
-        Public Function GetArrowHeadAtIndex(index As Integer) As Object
-            Return VAt("GetArrowHeadAtIndex", index)
-        End Function
-
-        Public Function GetArrowHeadCount() As Integer
-            Return V("GetArrowHeadCount")
-        End Function
-
         Public Function GetDisplayStyle() As Integer
             Return V("GetDisplayStyle")
         End Function
 
         Public Function GetLabel() As String
             Return CStr(If(V("GetLabel"), ""))
-        End Function
-
-        Public Function GetLineAtIndex(index As Integer) As Object
-            Return VAt("GetLineAtIndex", index)
-        End Function
-
-        Public Function GetLineCount() As Integer
-            Return V("GetLineCount")
-        End Function
-
-        Public Function GetNext() As DatumTag
-            Return NextSibling()
-        End Function
-
-        Public Function GetTextAngleAtIndex(index As Integer) As Double
-            Return VAt("GetTextAngleAtIndex", index)
-        End Function
-
-        Public Function GetTextAtIndex(index As Integer) As String
-            Return CStr(If(VAt("GetTextAtIndex", index), ""))
-        End Function
-
-        Public Function GetTextCount() As Integer
-            Return V("GetTextCount")
-        End Function
-
-        Public Function GetTextHeightAtIndex(index As Integer) As Double
-            Return VAt("GetTextHeightAtIndex", index)
-        End Function
-
-        Public Function GetTextInvertAtIndex(index As Integer) As Boolean
-            Return VAt("GetTextInvertAtIndex", index)
-        End Function
-
-        Public Function GetTextPositionAtIndex(index As Integer) As Object
-            Return VAt("GetTextPositionAtIndex", index)
-        End Function
-
-        Public Function GetTextRefPositionAtIndex(index As Integer) As Integer
-            Return VAt("GetTextRefPositionAtIndex", index)
-        End Function
-
-        Public Function GetTriangleAtIndex(index As Integer) As Object
-            Return VAt("GetTriangleAtIndex", index)
-        End Function
-
-        Public Function GetTriangleCount() As Integer
-            Return V("GetTriangleCount")
         End Function
 
         Public ReadOnly Property LeaderOrientation As Integer
@@ -257,27 +257,7 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class DatumTargetSym
-        Inherits SwObject
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
-
-        Public Function GetArcAtIndex(index As Integer) As Object
-            Return VAt("GetArcAtIndex", index)
-        End Function
-
-        Public Function GetArcCount() As Integer
-            Return V("GetArcCount")
-        End Function
-
-        Public Function GetArrowHeadAtIndex(index As Integer) As Object
-            Return VAt("GetArrowHeadAtIndex", index)
-        End Function
-
-        Public Function GetArrowHeadCount() As Integer
-            Return V("GetArrowHeadCount")
-        End Function
+        Inherits AnnotationSymbol(Of DatumTargetSym)
 
         Public Function GetDatumReferenceLabel(index As Integer) As String
             Return CStr(If(VAt("GetDatumReferenceLabel", index), ""))
@@ -295,44 +275,12 @@ Namespace SolidWorks.Interop.sldworks
             Return V("GetDisplayTargetArea")
         End Function
 
-        Public Function GetLineAtIndex(index As Integer) As Object
-            Return VAt("GetLineAtIndex", index)
-        End Function
-
-        Public Function GetLineCount() As Integer
-            Return V("GetLineCount")
-        End Function
-
-        Public Function GetNext() As DatumTargetSym
-            Return NextSibling()
-        End Function
-
         Public Function GetTargetAreaSize(index As Integer) As Double
             Return VAt("GetTargetAreaSize", index)
         End Function
 
         Public Function GetTargetShape() As Integer
             Return V("GetTargetShape")
-        End Function
-
-        Public Function GetTextAtIndex(index As Integer) As String
-            Return CStr(If(VAt("GetTextAtIndex", index), ""))
-        End Function
-
-        Public Function GetTextCount() As Integer
-            Return V("GetTextCount")
-        End Function
-
-        Public Function GetTextPositionAtIndex(index As Integer) As Object
-            Return VAt("GetTextPositionAtIndex", index)
-        End Function
-
-        Public Function GetTextRefPositionAtIndex(index As Integer) As Integer
-            Return VAt("GetTextRefPositionAtIndex", index)
-        End Function
-
-        Public Function GetTriangleCount() As Integer
-            Return V("GetTriangleCount")
         End Function
     End Class
 
@@ -439,58 +387,18 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class DisplayData
-        Inherits SwObject
+        Inherits AnnotationGraphics
 
         Public Function GetArcAtIndex2(index As Integer) As Object
             Return VAt("GetArcAtIndex2", index)
-        End Function
-
-        Public Function GetArcCount() As Integer
-            Return V("GetArcCount")
         End Function
 
         Public Function GetArrowHeadAtIndex2(index As Integer) As Object
             Return VAt("GetArrowHeadAtIndex2", index)
         End Function
 
-        Public Function GetArrowHeadCount() As Integer
-            Return V("GetArrowHeadCount")
-        End Function
-
         Public Function GetLineAtIndex3(index As Integer) As Object
             Return VAt("GetLineAtIndex3", index)
-        End Function
-
-        Public Function GetLineCount() As Integer
-            Return V("GetLineCount")
-        End Function
-
-        Public Function GetTextAngleAtIndex(index As Integer) As Double
-            Return VAt("GetTextAngleAtIndex", index)
-        End Function
-
-        Public Function GetTextAtIndex(index As Integer) As String
-            Return CStr(If(VAt("GetTextAtIndex", index), ""))
-        End Function
-
-        Public Function GetTextCount() As Integer
-            Return V("GetTextCount")
-        End Function
-
-        Public Function GetTextHeightAtIndex(index As Integer) As Double
-            Return VAt("GetTextHeightAtIndex", index)
-        End Function
-
-        Public Function GetTextInvertAtIndex(index As Integer) As Boolean
-            Return VAt("GetTextInvertAtIndex", index)
-        End Function
-
-        Public Function GetTextPositionAtIndex(index As Integer) As Object
-            Return VAt("GetTextPositionAtIndex", index)
-        End Function
-
-        Public Function GetTextRefPositionAtIndex(index As Integer) As Integer
-            Return VAt("GetTextRefPositionAtIndex", index)
         End Function
     End Class
 
@@ -637,30 +545,10 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class Gtol
-        Inherits SwObject
+        Inherits AnnotationSymbol(Of Gtol)
 
         Public Function GetAllAround() As Boolean
             Return V("GetAllAround")
-        End Function
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
-
-        Public Function GetArcAtIndex(index As Integer) As Object
-            Return VAt("GetArcAtIndex", index)
-        End Function
-
-        Public Function GetArcCount() As Integer
-            Return V("GetArcCount")
-        End Function
-
-        Public Function GetArrowHeadAtIndex(index As Integer) As Object
-            Return VAt("GetArrowHeadAtIndex", index)
-        End Function
-
-        Public Function GetArrowHeadCount() As Integer
-            Return V("GetArrowHeadCount")
         End Function
 
         Public Function GetArrowHeadInfo() As Object
@@ -723,14 +611,6 @@ Namespace SolidWorks.Interop.sldworks
             Return V("GetLeaderSide")
         End Function
 
-        Public Function GetLineAtIndex(index As Integer) As Object
-            Return VAt("GetLineAtIndex", index)
-        End Function
-
-        Public Function GetLineCount() As Integer
-            Return V("GetLineCount")
-        End Function
-
         Public Function GetNextGTOL() As Gtol
             Return NextSibling()
         End Function
@@ -741,48 +621,12 @@ Namespace SolidWorks.Interop.sldworks
             Return V("GetPTZHeight2.PtzHt") IsNot Nothing
         End Function
 
-        Public Function GetTextAngleAtIndex(index As Integer) As Double
-            Return VAt("GetTextAngleAtIndex", index)
-        End Function
-
-        Public Function GetTextAtIndex(index As Integer) As String
-            Return CStr(If(VAt("GetTextAtIndex", index), ""))
-        End Function
-
-        Public Function GetTextCount() As Integer
-            Return V("GetTextCount")
-        End Function
-
         Public Function GetTextFont() As String
             Return CStr(If(V("GetTextFont"), ""))
         End Function
 
-        Public Function GetTextHeightAtIndex(index As Integer) As Double
-            Return VAt("GetTextHeightAtIndex", index)
-        End Function
-
-        Public Function GetTextInvertAtIndex(index As Integer) As Boolean
-            Return VAt("GetTextInvertAtIndex", index)
-        End Function
-
         Public Function GetTextPoint() As Object
             Return V("GetTextPoint")
-        End Function
-
-        Public Function GetTextPositionAtIndex(index As Integer) As Object
-            Return VAt("GetTextPositionAtIndex", index)
-        End Function
-
-        Public Function GetTextRefPositionAtIndex(index As Integer) As Integer
-            Return VAt("GetTextRefPositionAtIndex", index)
-        End Function
-
-        Public Function GetTriangleAtIndex(index As Integer) As Object
-            Return VAt("GetTriangleAtIndex", index)
-        End Function
-
-        Public Function GetTriangleCount() As Integer
-            Return V("GetTriangleCount")
         End Function
 
         Public Function HasExtraLeader() As Boolean
@@ -795,11 +639,7 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class MultiJogLeader
-        Inherits SwObject
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
+        Inherits AnnotationObject(Of MultiJogLeader)
 
         Public Function GetArrowHeadAtIndex(index As Integer) As Object
             Return VAt("GetArrowHeadAtIndex", index)
@@ -816,24 +656,16 @@ Namespace SolidWorks.Interop.sldworks
         Public Function GetLineCount() As Integer
             Return V("GetLineCount")
         End Function
-
-        Public Function GetNext() As MultiJogLeader
-            Return NextSibling()
-        End Function
     End Class
 
     Partial Public Class Note
-        Inherits SwObject
+        Inherits AnnotationObject(Of Note)
 
         Public ReadOnly Property Angle As Double
             Get
                 Return V("Angle")
             End Get
         End Property
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
 
         Public Function GetBalloonInfo() As Object
             Return V("GetBalloonInfo")
@@ -857,10 +689,6 @@ Namespace SolidWorks.Interop.sldworks
 
         Public Function GetLeaderAtIndex(index As Integer) As Object
             Return VAt("GetLeaderAtIndex", index)
-        End Function
-
-        Public Function GetNext() As Note
-            Return NextSibling()
         End Function
 
         Public Function GetText() As String
@@ -910,30 +738,10 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class SFSymbol
-        Inherits SwObject
+        Inherits AnnotationSymbol(Of SFSymbol)
 
         Public Function GetAngle() As Double
             Return V("GetAngle")
-        End Function
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
-
-        Public Function GetArcAtIndex(index As Integer) As Object
-            Return VAt("GetArcAtIndex", index)
-        End Function
-
-        Public Function GetArcCount() As Integer
-            Return V("GetArcCount")
-        End Function
-
-        Public Function GetArrowHeadAtIndex(index As Integer) As Object
-            Return VAt("GetArrowHeadAtIndex", index)
-        End Function
-
-        Public Function GetArrowHeadCount() As Integer
-            Return V("GetArrowHeadCount")
         End Function
 
         Public Function GetDirectionOfLay() As Integer
@@ -948,40 +756,12 @@ Namespace SolidWorks.Interop.sldworks
             Return V("GetLeaderCount")
         End Function
 
-        Public Function GetLineAtIndex(index As Integer) As Object
-            Return VAt("GetLineAtIndex", index)
-        End Function
-
-        Public Function GetLineCount() As Integer
-            Return V("GetLineCount")
-        End Function
-
-        Public Function GetNext() As SFSymbol
-            Return NextSibling()
-        End Function
-
         Public Function GetSymbol() As Integer
             Return V("GetSymbol")
         End Function
 
         Public Function GetSymbolAllAround() As Boolean
             Return V("GetSymbolAllAround")
-        End Function
-
-        Public Function GetTextAtIndex(index As Integer) As String
-            Return CStr(If(VAt("GetTextAtIndex", index), ""))
-        End Function
-
-        Public Function GetTextCount() As Integer
-            Return V("GetTextCount")
-        End Function
-
-        Public Function GetTextPositionAtIndex(index As Integer) As Object
-            Return VAt("GetTextPositionAtIndex", index)
-        End Function
-
-        Public Function GetTextRefPositionAtIndex(index As Integer) As Integer
-            Return VAt("GetTextRefPositionAtIndex", index)
         End Function
 
         Public ReadOnly Property Orientation As Integer
@@ -1000,7 +780,7 @@ Namespace SolidWorks.Interop.sldworks
     End Structure
 
     Partial Public Class TableAnnotation
-        Inherits SwObject
+        Inherits AnnotationObject(Of TableAnnotation)
 
         Public ReadOnly Property AnchorType As Integer
             Get
@@ -1034,10 +814,6 @@ Namespace SolidWorks.Interop.sldworks
             Return CStr(If(V("DisplayedText(" & row & "," & column & ")"), ""))
         End Function
 
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
-
         Public Function GetCellTextFormat(row As Integer, column As Integer) As TextFormat
             Return If(Kids(Of TextFormat)().FirstOrDefault(Function(t) t.Name = row & "," & column), GetTextFormat())
         End Function
@@ -1048,10 +824,6 @@ Namespace SolidWorks.Interop.sldworks
 
         Public Function GetHeaderStyle() As Integer
             Return V("GetHeaderStyle")
-        End Function
-
-        Public Function GetNext() As TableAnnotation
-            Return NextSibling()
         End Function
 
         Public Function GetRowHeight(index As Integer) As Double
@@ -1144,27 +916,7 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class WeldSymbol
-        Inherits SwObject
-
-        Public Function GetAnnotation() As Annotation
-            Return FirstKid(Of Annotation)()
-        End Function
-
-        Public Function GetArcAtIndex(index As Integer) As Object
-            Return VAt("GetArcAtIndex", index)
-        End Function
-
-        Public Function GetArcCount() As Integer
-            Return V("GetArcCount")
-        End Function
-
-        Public Function GetArrowHeadAtIndex(index As Integer) As Object
-            Return VAt("GetArrowHeadAtIndex", index)
-        End Function
-
-        Public Function GetArrowHeadCount() As Integer
-            Return V("GetArrowHeadCount")
-        End Function
+        Inherits AnnotationSymbol(Of WeldSymbol)
 
         Public Function GetContour(top As Object) As Integer
             Return V("GetContour(" & top & ")")
@@ -1180,18 +932,6 @@ Namespace SolidWorks.Interop.sldworks
 
         Public Function GetLeaderCount() As Integer
             Return V("GetLeaderCount")
-        End Function
-
-        Public Function GetLineAtIndex(index As Integer) As Object
-            Return VAt("GetLineAtIndex", index)
-        End Function
-
-        Public Function GetLineCount() As Integer
-            Return V("GetLineCount")
-        End Function
-
-        Public Function GetNext() As WeldSymbol
-            Return NextSibling()
         End Function
 
         Public Function GetPeripheral() As Boolean
@@ -1216,30 +956,6 @@ Namespace SolidWorks.Interop.sldworks
 
         Public Function GetText(whichText As Integer) As String
             Return CStr(If(VAt("GetText", whichText), ""))
-        End Function
-
-        Public Function GetTextAtIndex(index As Integer) As String
-            Return CStr(If(VAt("GetTextAtIndex", index), ""))
-        End Function
-
-        Public Function GetTextCount() As Integer
-            Return V("GetTextCount")
-        End Function
-
-        Public Function GetTextPositionAtIndex(index As Integer) As Object
-            Return VAt("GetTextPositionAtIndex", index)
-        End Function
-
-        Public Function GetTextRefPositionAtIndex(index As Integer) As Integer
-            Return VAt("GetTextRefPositionAtIndex", index)
-        End Function
-
-        Public Function GetTriangleAtIndex(index As Integer) As Object
-            Return VAt("GetTriangleAtIndex", index)
-        End Function
-
-        Public Function GetTriangleCount() As Integer
-            Return V("GetTriangleCount")
         End Function
 
         Public Function HasExtraLeader() As Boolean

@@ -58,23 +58,28 @@ Namespace SolidWorks.Interop.sldworks
         End Function
     End Class
 
-    Partial Public Class SketchArc
+    ''' <summary>A sketch segment with a start and an end point (line, arc, ellipse).</summary>
+    Public MustInherit Class SketchCurve
         Inherits SketchSegment
-
-        Public Function GetCenterPoint2() As SketchPoint
-            Return SketchPoint.At(V("GetCenterPoint2"))
-        End Function
 
         Public Function GetEndPoint2() As SketchPoint
             Return SketchPoint.At(V("GetEndPoint2"))
         End Function
 
-        Public Function GetRadius() As Double
-            Return V("GetRadius")
-        End Function
-
         Public Function GetStartPoint2() As SketchPoint
             Return SketchPoint.At(V("GetStartPoint2"))
+        End Function
+    End Class
+
+    Partial Public Class SketchArc
+        Inherits SketchCurve
+
+        Public Function GetCenterPoint2() As SketchPoint
+            Return SketchPoint.At(V("GetCenterPoint2"))
+        End Function
+
+        Public Function GetRadius() As Double
+            Return V("GetRadius")
         End Function
     End Class
 
@@ -164,14 +169,10 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class SketchEllipse
-        Inherits SketchSegment
+        Inherits SketchCurve
 
         Public Function GetCenterPoint2() As SketchPoint
             Return SketchPoint.At(V("GetCenterPoint2"))
-        End Function
-
-        Public Function GetEndPoint2() As SketchPoint
-            Return SketchPoint.At(V("GetEndPoint2"))
         End Function
 
         Public Function GetMajorPoint2() As SketchPoint
@@ -185,13 +186,10 @@ Namespace SolidWorks.Interop.sldworks
         Public Function GetRotationDir() As Integer
             Return V("GetRotationDir")
         End Function
-
-        Public Function GetStartPoint2() As SketchPoint
-            Return SketchPoint.At(V("GetStartPoint2"))
-        End Function
     End Class
 
-    Partial Public Class SketchHatch
+    ''' <summary>What a sketch hatch and a face hatch share: colour, layer, pattern and solid fill.</summary>
+    Public MustInherit Class Hatch
         Inherits SwObject
 
         Public ReadOnly Property Color As Integer
@@ -200,19 +198,9 @@ Namespace SolidWorks.Interop.sldworks
             End Get
         End Property
 
-        Public Function GetFace() As Face2
-            Return FirstKid(Of Face2)()
-        End Function
-
         Public ReadOnly Property Layer As String
             Get
                 Return CStr(If(V("Layer"), ""))
-            End Get
-        End Property
-
-        Public ReadOnly Property LayerOverride As Integer
-            Get
-                Return V("LayerOverride")
             End Get
         End Property
 
@@ -229,16 +217,22 @@ Namespace SolidWorks.Interop.sldworks
         End Property
     End Class
 
+    Partial Public Class SketchHatch
+        Inherits Hatch
+
+        Public Function GetFace() As Face2
+            Return FirstKid(Of Face2)()
+        End Function
+
+        Public ReadOnly Property LayerOverride As Integer
+            Get
+                Return V("LayerOverride")
+            End Get
+        End Property
+    End Class
+
     Partial Public Class SketchLine
-        Inherits SketchSegment
-
-        Public Function GetEndPoint2() As SketchPoint
-            Return SketchPoint.At(V("GetEndPoint2"))
-        End Function
-
-        Public Function GetStartPoint2() As SketchPoint
-            Return SketchPoint.At(V("GetStartPoint2"))
-        End Function
+        Inherits SketchCurve
     End Class
 
     Partial Public Class SketchParabola

@@ -220,35 +220,11 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Partial Public Class FaceHatch
-        Inherits SwObject
-
-        Public ReadOnly Property Color As Integer
-            Get
-                Return V("Color")
-            End Get
-        End Property
+        Inherits Hatch
 
         Public ReadOnly Property Face As Face2
             Get
                 Return FirstKid(Of Face2)()
-            End Get
-        End Property
-
-        Public ReadOnly Property Layer As String
-            Get
-                Return CStr(If(V("Layer"), ""))
-            End Get
-        End Property
-
-        Public ReadOnly Property Pattern As String
-            Get
-                Return CStr(If(V("Pattern"), ""))
-            End Get
-        End Property
-
-        Public ReadOnly Property SolidFill As Boolean
-            Get
-                Return V("SolidFill")
             End Get
         End Property
     End Class

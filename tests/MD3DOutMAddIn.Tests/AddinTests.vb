@@ -81,8 +81,8 @@ Public Class AddinTests
     <Fact>
     Public Sub RegisterFunctionWritesTheAddinKeys_UnregisterFunctionRemovesThem()
         Dim t = GetType(MD3DOutMAddIn.MD3DOutMAddIn)
-        Dim addinKey = "SOFTWARE\M-Draf3DPremium\Addins\{" & t.GUID.ToString() & "}"
-        Dim startupKey = "Software\M-Draf3DPremium\AddInsStartup\{" & t.GUID.ToString() & "}"
+        Dim addinKey = "SOFTWARE\" & MD3DOutMAddIn.MD3DOutMAddIn.progRegName & "\Addins\{" & t.GUID.ToString() & "}"
+        Dim startupKey = "Software\" & MD3DOutMAddIn.MD3DOutMAddIn.progRegName & "\AddInsStartup\{" & t.GUID.ToString() & "}"
         MD3DOutMAddIn.MD3DOutMAddIn.RegisterFunction(t)
         Using k = Registry.LocalMachine.OpenSubKey(addinKey)
             Assert.Equal("MD3DOutMAddIn", k.GetValue("Title"))

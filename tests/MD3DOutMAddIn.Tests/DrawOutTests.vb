@@ -52,8 +52,8 @@ Public Class DrawOutTests
         AssertPoints({150, 120, 150, 140}, lines(lines.Count - 1))
         AssertPoints({125, 140, 150, 140, 100, 140}, arcs(1))
         Assert.Equal("25", arcs(1).Values(0))
-        ' Everything at the top level is tagged as converted.
-        Assert.All(doc.DB.Entities.Where(Function(e) e.Owner < 0), Sub(e) Assert.Equal("1", e.Props("M-Draf3D")))
+        ' Everything at the top level is tagged as converted: one property, "1".
+        Assert.All(doc.DB.Entities.Where(Function(e) e.Owner < 0), Sub(e) Assert.Equal("1", Assert.Single(e.Props).Value))
         addin.DisconnectFromSW()
     End Sub
 
@@ -71,12 +71,11 @@ Public Class DrawOutTests
         Assert.Equal({"Line", "Line", "Text"}, frame.Select(Function(e) e.Kind))
         AssertPoints({0, 0, 297, 0}, frame(0))
         Assert.All(frame, Sub(e) Assert.Empty(e.Props))
-        ' The drawing follows: tagged M-Draf3D, its M-Draf3DAp tag used to select it and then removed.
+        ' The drawing follows: tagged as converted ("1"); its merge tag ("2") selected it and was then removed.
         Dim added = doc.DB.Entities.Skip(3).Where(Function(e) e.Owner < 0).ToList()
         Assert.Equal(13, added.Count)
         Assert.All(added, Sub(e)
-                              Assert.Equal("1", e.Props("M-Draf3D"))
-                              Assert.False(e.Props.ContainsKey("M-Draf3DAp"))
+                              Assert.Equal("1", Assert.Single(e.Props).Value)
                           End Sub)
         Assert.Equal(added.Select(Function(e) e.Index), doc.DB.Selection())
         Dim l1 = doc.DB.Entities(3)

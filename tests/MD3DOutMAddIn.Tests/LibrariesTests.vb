@@ -1,7 +1,9 @@
+Imports System.IO
 Imports MD3DOutMAddIn
+Imports SolidWorks.Interop.sldworks
 Imports Xunit
 
-''' <summary>The geometry rules that the conversion jobs rest on (Libraries.vb).</summary>
+''' <summary>Rules that the conversion jobs rest on (Libraries.vb, SubProcs.vb).</summary>
 Public Class LibrariesTests
     <Fact>
     Public Sub Circle3P_FindsTheCircleThroughThreePointsAndRefusesCollinearOnes()
@@ -12,5 +14,25 @@ Public Class LibrariesTests
         Assert.Equal(Math.Sqrt(2), rad, 9)
 
         Assert.Equal(0, Libraries.Circle3P({0.0, 0, 0}, {1.0, 1.0, 0}, {2.0, 2.0, 0}, cp, rad))
+    End Sub
+
+    <Fact>
+    Public Sub GetEnvFileName_TakesTheFirstFolderOfTheTemplateListThatHoldsTheStyleFile()
+        Dim first = Path.Combine(Path.GetTempPath(), "templatesA")
+        Dim second = Path.Combine(Path.GetTempPath(), "templatesB")
+        Directory.CreateDirectory(first)
+        Directory.CreateDirectory(second)
+        File.WriteAllText(Path.Combine(second, "Mdraf3D.Enu"), "")
+        Dim sw As New SldWorks()
+        Utility.swAppObj = sw
+        Dim envFile = "", dimFile = ""
+
+        sw.UserPreferenceStrings(6) = first & "\;" & second & "\"
+        Assert.True(SubProcs.GetEnvFileName(envFile, dimFile))
+        Assert.Equal(second & "\Mdraf3D.Enu", envFile)
+        Assert.Equal(second & "\Mdraf3D.Deu", dimFile)
+
+        sw.UserPreferenceStrings(6) = first
+        Assert.False(SubProcs.GetEnvFileName(envFile, dimFile))
     End Sub
 End Class
