@@ -146,10 +146,12 @@ Public Class DraftDocument
     ''' <summary>The view commands run on it, in order (viewZoomAll, OpToDefault, ReDrawAll).</summary>
     Public ReadOnly Commands As New List(Of String)
 
-    ''' <summary>Moves the WorkDB's entities into the DB, shifted by x, y, and empties the WorkDB. Returns how many were moved.</summary>
+    ''' <summary>Moves the WorkDB's entities into the DB with the lower-left corner of their extent at x, y, and empties the WorkDB. Returns how many were moved.</summary>
     Public Function cmdAppendWorkDB(mode As Integer, x As Double, y As Double, name As String) As Integer
         Dim moved = WorkDB.Live()
-        DB.Append(moved, x, y)
+        If moved.Count = 0 Then Return 0
+        Dim corner = WorkDB.LowerLeft()
+        DB.Append(moved, x - corner(0), y - corner(1))
         WorkDB.Entities.Clear()
         Return moved.Count
     End Function

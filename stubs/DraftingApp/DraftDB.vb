@@ -299,6 +299,14 @@ Public Class DraftDB
         Return Entities.Where(Function(e) Not e.Deleted).ToList()
     End Function
 
+    Friend Function LowerLeft() As Double()
+        Dim box = NewBox()
+        For Each e In TopLevel()
+            GrowBox(box, e)
+        Next
+        Return {box(0), box(1)}
+    End Function
+
     Public Function Selection() As List(Of Integer)
         Return Entities.Where(Function(e) e.Selected AndAlso Not e.Deleted).Select(Function(e) e.Index).ToList()
     End Function

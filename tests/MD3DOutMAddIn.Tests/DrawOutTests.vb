@@ -78,9 +78,8 @@ Public Class DrawOutTests
                               Assert.Equal("1", Assert.Single(e.Props).Value)
                           End Sub)
         Assert.Equal(added.Select(Function(e) e.Index), doc.DB.Selection())
-        Dim l1 = doc.DB.Entities(3)
-        Assert.Equal(100, l1.Points(2) - l1.Points(0), 6)
-        Assert.Equal(l1.Points(1), l1.Points(3), 6)
+        ' Merged where the drawing has it, as in a new document.
+        AssertPoints({20, 20, 120, 20}, doc.DB.Entities(3))
         Assert.Contains("ReDrawAll", doc.Commands)
         addin.DisconnectFromSW()
     End Sub
