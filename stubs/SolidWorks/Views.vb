@@ -551,10 +551,14 @@ Namespace SolidWorks.Interop.sldworks
             Return NextSibling()
         End Function
 
-        ''' <summary>The view's edges as held, else those of its shown components (ShownParts), one after another.</summary>
+        ''' <summary>The view's edges as held, then its tangent edges (held as TangentPolyLinesAndCurves) unless
+        ''' SetDisplayTangentEdges2(0) hid them; else those of its shown components (ShownParts), one after another.</summary>
         Public Function GetPolyLinesAndCurves(crossHatchOption As Object) As Object
             Dim parts = ShownParts()
-            If parts.Count = 0 OrElse Values.ContainsKey("GetPolyLinesAndCurves") Then Return V("GetPolyLinesAndCurves")
+            If parts.Count = 0 OrElse Values.ContainsKey("GetPolyLinesAndCurves") Then
+                If Not TangentShown() Then Return V("GetPolyLinesAndCurves")
+                Return If(TryCast(V("GetPolyLinesAndCurves"), Object()), {}).Concat(DirectCast(V("TangentPolyLinesAndCurves"), Object())).ToArray()
+            End If
             Return parts.SelectMany(Function(c) DirectCast(c.V("GetPolyLinesAndCurves"), Object())).ToArray()
         End Function
 
@@ -562,10 +566,16 @@ Namespace SolidWorks.Interop.sldworks
             Dim parts = ShownParts()
             If parts.Count = 0 OrElse Values.ContainsKey("GetPolyLinesAndCurvesCount") Then
                 PointCount = V("GetPolyLinesAndCurvesCount.PointCount")
-                Return V("GetPolyLinesAndCurvesCount")
+                If Not TangentShown() Then Return V("GetPolyLinesAndCurvesCount")
+                PointCount += CInt(V("TangentPolyLinesAndCurvesCount.PointCount"))
+                Return CInt(V("GetPolyLinesAndCurvesCount")) + CInt(V("TangentPolyLinesAndCurvesCount"))
             End If
             PointCount = parts.Sum(Function(c) CInt(c.V("GetPolyLinesAndCurvesCount.PointCount")))
             Return parts.Sum(Function(c) CInt(c.V("GetPolyLinesAndCurvesCount")))
+        End Function
+
+        Private Function TangentShown() As Boolean
+            Return Values.ContainsKey("TangentPolyLinesAndCurves") AndAlso Not Equals(V("TangentEdges"), 0)
         End Function
 
         ''' <summary>The components below the view (drawing components, or the referenced assembly's tree) that hold

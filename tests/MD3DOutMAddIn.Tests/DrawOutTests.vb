@@ -47,13 +47,26 @@ Public Class DrawOutTests
         Assert.Equal("Circle", parts(2).Kind)
         AssertPoints({150, 100}, parts(2))
         Assert.Equal("4", parts(2).Values(0))
-        ' The model view at (100, 120), scale 1:2: two edges and a half circle.
-        AssertPoints({100, 120, 150, 120}, lines(lines.Count - 2))
-        AssertPoints({150, 120, 150, 140}, lines(lines.Count - 1))
+        ' The model view at (100, 120), scale 1:2: two edges and a half circle, then its tangent edge.
+        AssertPoints({100, 120, 150, 120}, lines(lines.Count - 3))
+        AssertPoints({150, 120, 150, 140}, lines(lines.Count - 2))
+        AssertPoints({100, 130, 150, 130}, lines(lines.Count - 1))
         AssertPoints({125, 140, 150, 140, 100, 140}, arcs(1))
         Assert.Equal("25", arcs(1).Values(0))
         ' Everything at the top level is tagged as converted: one property, "1".
         Assert.All(doc.DB.Entities.Where(Function(e) e.Owner < 0), Sub(e) Assert.Equal("1", Assert.Single(e.Props).Value))
+        addin.DisconnectFromSW()
+    End Sub
+
+    <Fact>
+    Public Sub DrawOut_WithoutTangentEdges_LeavesThemOut()
+        Dim addin As MD3DOutMAddIn.MD3DOutMAddIn = Nothing
+        Host.Load(addin, "drawOut/tempmdout.slddrw", "drawOut/tangent/mdoutopt.ini")
+        addin.drawOut()
+
+        Dim lines = Ents(Assert.Single(DraftApplication.Documents), "Line")
+        AssertPoints({150, 120, 150, 140}, lines.Last())
+        Assert.Contains("SetDisplayTangentEdges2 Drawing View1 0", SldWorks.Log)
         addin.DisconnectFromSW()
     End Sub
 
@@ -73,7 +86,7 @@ Public Class DrawOutTests
         Assert.All(frame, Sub(e) Assert.Empty(e.Props))
         ' The drawing follows: tagged as converted ("1"); its merge tag ("2") selected it and was then removed.
         Dim added = doc.DB.Entities.Skip(3).Where(Function(e) e.Owner < 0).ToList()
-        Assert.Equal(13, added.Count)
+        Assert.Equal(14, added.Count)
         Assert.All(added, Sub(e)
                               Assert.Equal("1", Assert.Single(e.Props).Value)
                           End Sub)
