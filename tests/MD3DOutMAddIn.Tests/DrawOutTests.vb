@@ -6,14 +6,6 @@ Imports Xunit
 ''' as the example host runs them.</summary>
 Public Class DrawOutTests
 
-    Private Shared Sub AssertPoints(expected() As Double, e As DraftEntity)
-        Assert.Equal(expected, e.Points.Select(Function(p) Math.Round(p, 6)).ToArray())
-    End Sub
-
-    Private Shared Function Ents(doc As DraftDocument, kind As String) As List(Of DraftEntity)
-        Return doc.DB.Entities.Where(Function(e) e.Kind = kind AndAlso Not e.Deleted).ToList()
-    End Function
-
     <Fact>
     Public Sub DrawOut_WritesTheSheetSketchHatchBlockAndModelViewIntoANewDocument()
         Dim addin As MD3DOutMAddIn.MD3DOutMAddIn = Nothing

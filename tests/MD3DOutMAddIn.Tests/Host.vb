@@ -38,4 +38,13 @@ Public Module Host
         addin.ConnectToSW(sw, 1)
         Return sw
     End Function
+
+    ''' <summary>A document's live entities of a kind, in order.</summary>
+    Public Function Ents(doc As DraftDocument, kind As String) As List(Of DraftEntity)
+        Return doc.DB.Entities.Where(Function(e) e.Kind = kind AndAlso Not e.Deleted).ToList()
+    End Function
+
+    Public Sub AssertPoints(expected() As Double, e As DraftEntity)
+        Assert.Equal(expected, e.Points.Select(Function(p) Math.Round(p, 6)).ToArray())
+    End Sub
 End Module

@@ -6,17 +6,6 @@ Imports Xunit
 ''' <summary>The add-in's jobs on the samples of example/, as the example host runs them.</summary>
 Public Class JobTests
 
-    Private Shared Sub AssertPoints(expected() As Double, e As DraftEntity)
-        Assert.Equal(expected.Length, e.Points.Count)
-        For i = 0 To expected.Length - 1
-            Assert.Equal(expected(i), e.Points(i), 6)
-        Next
-    End Sub
-
-    Private Shared Function Ents(doc As DraftDocument, kind As String) As List(Of DraftEntity)
-        Return doc.DB.Entities.Where(Function(e) e.Kind = kind).ToList()
-    End Function
-
     ''' <summary>The lines SolidWorks was asked since start.</summary>
     Private Shared Function LogSince(start As Integer) As List(Of String)
         Return SldWorks.Log.Skip(start).ToList()
