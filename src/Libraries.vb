@@ -1262,6 +1262,7 @@ Module Libraries
         If defLineS = -1 Then defLineS = GetLineTypeNum(entAttr.lineStyleIndex)         '定義ラインスタイル取得
         If defLineW = -1 Then defLineW = GetLineWidthNum(entAttr.lineWidth)             '定義線幅取得
         pDBObj.DefLayer = defLayer
+        pDBObj.DefColor = defColor
         pDBObj.DefPen = defLineW
         pDBObj.DefLineStyle = defLineS
         pDBObj.DefConst = 0
@@ -1597,12 +1598,12 @@ Module Libraries
         ' is done on x. Any other direction uses the extreme-point search of getMinMax2.
         If Math.Round(Math.Abs(p2.x - p1.x), 8) = 0 Then   '  2点が垂直方向あり
             '1が上
-            If p1.y < tp.y Then tp.y = p1.y
+            If p2.y < tp.y Then tp.y = p2.y
             If p1.y > p2.y Then p2.y = p1.y
             fType = 1
         ElseIf Math.Round(Math.Abs(p2.y - p1.y), 8) = 0 Then   '  2点が水平方向あり
             '2が下
-            If p1.x < tp.x Then tp.x = p1.x
+            If p2.x < tp.x Then tp.x = p2.x
             If p1.x > p2.x Then p2.x = p1.x
             fType = 2
         Else

@@ -332,8 +332,9 @@ Partial Public Class MD3DOutMAddIn
         drwPath = GetDrawName(5)
         ' The list file is read as Shift_JIS, two lines per model: the model to open, then the
         ' path its drawing is saved to. If the last line has no partner, envDrwName is Nothing.
+        ' A list that cannot be opened leaves the reader unset, and the loop is skipped.
         Dim reader As System.IO.StreamReader = New System.IO.StreamReader(drwPath, System.Text.Encoding.GetEncoding("Shift_JIS"))
-        Do While reader.Peek() > -1
+        Do While Not IsNothing(reader) AndAlso reader.Peek() > -1
             modlName = reader.ReadLine
             envDrwName = reader.ReadLine
             isModel = GetDrawObj(modlName)

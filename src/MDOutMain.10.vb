@@ -522,7 +522,7 @@ Partial Module MDOutMain
                 For J = 0 To iColmn - 1
                     ' This value is compared below against the horizontal text justification
                     ' values.
-                    lColSt = swTableA(i, J)
+                    lColSt = swTableA.CellTextHorizontalJustification(i, J)
                     lRowVAlign = swTableA.CellTextVerticalJustification(i, J)
                     swTxtFmt = swTableA.GetCellTextFormat(i, J)
                     strText = swTableA.DisplayedText(i, J)

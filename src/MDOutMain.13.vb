@@ -255,14 +255,15 @@ Partial Module MDOutMain
                                         dDstAng = dDstAng + 2 * Math.PI
                                     End If
 
-                                    ' The point count is the ceiling of sweep / 10°. A 95° sweep
-                                    ' gives 9.5, so there are 10 points: 0° to 80° in 10° steps,
-                                    ' then the exact end point.
+                                    ' The point count is the ceiling of sweep / 10° plus the end
+                                    ' point. A 95° sweep gives 9.5, so there are 11 points: 0° to
+                                    ' 90° in 10° steps, then the exact end point.
                                     dArcDlt = (dDstAng - dSrcAng) / dDltAng
                                     lCtLine = Int(dArcDlt)
                                     If dArcDlt - lCtLine > 0 Then
                                         lCtLine = lCtLine + 1
                                     End If
+                                    lCtLine = lCtLine + 1
                                     iInitAng = 0
                                 End If
                             End If

@@ -203,7 +203,7 @@ Partial Module MDOutMain
                         ' face change nothing.
                         Call PutDbAttr(ent)
                         If hType > -1 Then
-                            Call MakeHatches(swFace, hType, hFlag, viewPos, viewSR, viewSR)
+                            Call MakeHatches(swFace, hType, hFlag, viewPos, viewSR, baseSR)
                         Else
                             Call MakeHatches(swFace, 0, hFlag, viewPos, viewSR, baseSR)
                         End If

@@ -214,7 +214,7 @@ Partial Module MDOutMain
                                     retBlkenum = PutLineSC(sPnt, ePnt, vecXform, myScale)
                                 Else
                                     retLong = IsStraight(edObj, arrayCount, lType)
-                                    If retLong <= 0 Then
+                                    If retLong = -1 Then
                                         ' In a detail view, a curved "line" record may be the
                                         ' detail circle. A positive radius from
                                         ' GetDetailCircleData means it matched the base view and
@@ -247,6 +247,10 @@ Partial Module MDOutMain
                                         Else
                                             retBlkenum = PutPolySplinesSC(vecXform, edObj, arrayCount, lType, addflgArry, myScale)
                                         End If
+                                    ElseIf retLong = 0 Then
+                                        Call getMinMax2(edObj, arrayCount, lType, sPnt, ePnt)
+                                        arrayCount = arrayCount + (lType * 3)
+                                        retBlkenum = PutLineSC(sPnt, ePnt, vecXform, myScale)
                                     Else
                                         Call getMinMax3(edObj, arrayCount, lType, sPnt, ePnt)
                                         arrayCount = arrayCount + (lType * 3)
@@ -490,7 +494,7 @@ Partial Module MDOutMain
                 swBody = Nothing
             End If
 
-            swLView.SetDisplayMode3(False, dispMode, hlrDis, shadeEdgeFlag)
+            swLView.SetDisplayMode3(uId, dispMode, hlrDis, shadeEdgeFlag)
 
             If swLView.GetAnnotationCount() > 0 Then
                 Call CreateAnnotations(swLView, vecXform, addflgArry, retDble, baseScaleRatio)

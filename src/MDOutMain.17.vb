@@ -146,7 +146,7 @@ Partial Module MDOutMain
                                 ElseIf (mode = 1) Then
                                     hiddenArray(viewCount) = drawComp.Visible
                                     selData.View = defView
-                                    drawComp.Select4(False, Nothing, False)
+                                    drawComp.Select4(False, selData, False)
                                     selfdModel.HideComponent2()
                                     ' The selection is cleared after each hide or show, so the
                                     ' next component starts from an empty selection.
@@ -206,18 +206,18 @@ Partial Module MDOutMain
                 chidComp = swSubDComps(indx)
                 If (Not IsNothing(chidComp)) Then
                     drawComp = chidComp.Component
-                    childModel = drawComp.GetModelDoc2()
+                    If IsNothing(drawComp) Then childModel = Nothing Else childModel = drawComp.GetModelDoc2()
                     If Not IsNothing(childModel) Then
                         If (childModel.GetType() = swDocumentTypes_e.swDocPART) Then
-                            ' The component is selected by its Name2 with selection type COMPONENT
-                            ' before ShowComponent2 acts on it.
-                            selfdModel.Extension.SelectByID2(drawComp.Name2, "COMPONENT", 0, 0, 0, False, 0, Nothing, swSelectOption_e.swSelectOptionDefault)
+                            ' The component is selected by its Name2 at its view, as a drawing names
+                            ' it, with selection type COMPONENT before ShowComponent2 acts on it.
+                            selfdModel.Extension.SelectByID2(drawComp.Name2 & "@" & swLView.GetName2(), "COMPONENT", 0, 0, 0, False, 0, Nothing, swSelectOption_e.swSelectOptionDefault)
                             selfdModel.ShowComponent2()
                             selfdModel.ClearSelection2(True)
                             OutPutDrawData(addMode, gupMode, cupMode, baseScaleRatio, mp, swLView, pDocObj)
                             ' The part is selected again by name because the clear above dropped
                             ' the selection that the hide needs.
-                            selfdModel.Extension.SelectByID2(drawComp.Name2, "COMPONENT", 0, 0, 0, False, 0, Nothing, swSelectOption_e.swSelectOptionDefault)
+                            selfdModel.Extension.SelectByID2(drawComp.Name2 & "@" & swLView.GetName2(), "COMPONENT", 0, 0, 0, False, 0, Nothing, swSelectOption_e.swSelectOptionDefault)
                             selfdModel.HideComponent2()
                             selfdModel.ClearSelection2(True)
                         End If
@@ -349,10 +349,11 @@ Partial Module MDOutMain
                                     ReDim hiddenArray(viewCount)
                                 End If
                                 ' Reserves seven block slots per part, so 3 parts give an upper
-                                ' bound of 21. ReDim without Preserve discards the -1 and empty
-                                ' values set above.
-                                ReDim blkENumArry(viewCount * 7)
-                                ReDim blkNameArry(viewCount * 7)
+                                ' bound of 21, and never fewer than the seven of one view.
+                                ' ReDim without Preserve discards the -1 and empty values set
+                                ' above.
+                                ReDim blkENumArry(Math.Max(viewCount * 7, 7))
+                                ReDim blkNameArry(Math.Max(viewCount * 7, 7))
                                 viewCount = 0
                                 GetTreeCtlItem(swTCItem, viewCount, hiddenArray, 1)
                                 PutTreeCtlItem(swTCItem, addMode, gupMode, cupMode, baseScaleRatio, mp, swLView, pDocObj)
@@ -383,6 +384,7 @@ Partial Module MDOutMain
                                 SubDrawingComponent(swDrawComp, viewCount, hiddenArray, 1, swLView)
                                 PutSubDrawItem(swDrawComp, addMode, gupMode, cupMode, baseScaleRatio, mp, swLView, pDocObj)
                                 viewCount = 0
+                                SubDrawingComponent(swDrawComp, viewCount, hiddenArray, 2, swLView)
                             End If
                             swDrawComp = Nothing
                         End If

@@ -14,6 +14,7 @@ Function PutSplines(viewPos As Object, splArray As Object, ByRef sNum As Integer
     Dim closingV As Long
     Dim ii As Long
     Dim jj As Long
+    Dim jnt As Long
     Dim curDbindex As Long
 
     PutSplines = -1
@@ -55,20 +56,26 @@ Function PutSplines(viewPos As Object, splArray As Object, ByRef sNum As Integer
 
         residualPnts = numPnts - reminSpln * 300
 
-        ReDim splnVrtArray(600)
+        ReDim splnVrtArray(602)
 
         For ii = 0 To reminSpln - 1
 
-            For jj = 0 To 599
-                splnVrtArray(jj) = vertics(jj + ii * 600)
+            ' A chunk after the first also starts at the last point of the one before, so the
+            ' pieces meet.
+            jnt = Math.Min(ii, 1)
+            For jj = 0 To 599 + jnt * 2
+                splnVrtArray(jj) = vertics(jj + ii * 600 - jnt * 2)
             Next
 
-            PutSplines = pDBObj.putSpln(300, splnVrtArray, 0)
+            PutSplines = pDBObj.putSpln(300 + jnt, splnVrtArray, 0)
 
         Next
 
         If residualPnts > 0 Then
 
+            ' With the joint first, the piece holds every residual point. A closed curve's last
+            ' point is its first one, appended below.
+            residualPnts = residualPnts + 1 - closingV
             ReDim splnVrtArray((residualPnts + closingV) * 2)
             ' The residual chunk starts at the last point of the previous chunk, so the two pieces
             ' meet.
@@ -163,6 +170,7 @@ Function PutPolySplinesSC(viewPos As Object, _
     Dim closingV As Integer
     Dim ii As Long
     Dim jj As Long
+    Dim jnt As Long
     Dim curDbindex As Long
 
     PutPolySplinesSC = -1
@@ -208,16 +216,19 @@ Function PutPolySplinesSC(viewPos As Object, _
 
         residualPnts = numPnts - reminSpln * 300
 
-        ReDim splnVrtArray(600)
+        ReDim splnVrtArray(602)
 
         For ii = 0 To reminSpln - 1
 
-            For jj = 0 To 599
-                splnVrtArray(jj) = vertics(jj + ii * 600)
+            ' A chunk after the first also starts at the last point of the one before, so the
+            ' pieces meet.
+            jnt = Math.Min(ii, 1)
+            For jj = 0 To 599 + jnt * 2
+                splnVrtArray(jj) = vertics(jj + ii * 600 - jnt * 2)
             Next
 
             PutPolySplinesSC = pDBObj.putSpln( _
-                                                  300, _
+                                                  300 + jnt, _
                                                   splnVrtArray, _
                                                   0 _
                                                   )

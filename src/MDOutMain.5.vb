@@ -277,9 +277,15 @@ Partial Module MDOutMain
             ' GetValue3 returns an array; only the value for the active configuration is used.
             dimValue = swDim.GetValue3(CType(swInConfigurationOpts_e.swThisConfiguration, Integer), "")(0)
 
-            ' Abs keeps both digit counts non-negative.
+            ' Abs keeps both digit counts non-negative. A tolerance precision of -2 is the
+            ' document's for this dimension type, where -3 follows the value's precision.
             prePrec = Math.Abs(swDispDim.GetPrimaryPrecision2())
-            postPrec = Math.Abs(swDispDim.GetPrimaryTolPrecision2())
+            If swDispDim.GetPrimaryTolPrecision2() = -2 Then
+                postPrec = GetDimPrecValue(swDispDim.Type2, 2)
+                If postPrec = -3 Then postPrec = dimPrec
+            Else
+                postPrec = Math.Abs(swDispDim.GetPrimaryTolPrecision2())
+            End If
             swDimTol = swDim.Tolerance
             tolStr = ""
 
@@ -347,7 +353,7 @@ Partial Module MDOutMain
                         ' writes them on one line with a slash.
                         If swDimTol.FitDisplayStyle = 1 Or swDimTol.FitDisplayStyle = 2 Then
 
-                            If swDimTol.FitDisplayStyle = 1 Then
+                            If swDimTol.FitDisplayStyle = 2 Then
 
                                 'Get rid the box display 
                                 SDDL = ""

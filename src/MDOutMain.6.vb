@@ -142,14 +142,15 @@ Partial Module MDOutMain
         precDigit = Math.Abs(swDispDim.GetPrimaryTolPrecision2)
 
 
+        ' The text before and after the value goes around the value code of the dimension string.
         If textVal1Str.Length > 0 Then
             textVal1Str = ConvSymText(textVal1Str)
-            strMidStr = textVal1Str & strMidStr
+            dimValStr = dimValStr.Replace(strMidStr, textVal1Str & strMidStr)
         End If
 
         If textVal2Str.Length > 0 Then
             textVal2Str = ConvSymText(textVal2Str)
-            strMidStr = strMidStr & textVal2Str
+            dimValStr = dimValStr.Replace(strMidStr, strMidStr & textVal2Str)
         End If
 
         If swDispDim.ShowParenthesis Then

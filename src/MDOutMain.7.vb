@@ -226,9 +226,9 @@ Partial Module MDOutMain
                         swFit = swTol.GetHoleFitValue
                         swShrFit = swTol.GetShaftFitValue
                         If swTol.FitDisplayStyle = 1 Or swTol.FitDisplayStyle = 2 Then
-                            ' Style 1 clears codeO and codeE for the rest of this call. Case 8 is
+                            ' Style 2 clears codeO and codeE for the rest of this call. Case 8 is
                             ' not reached in the same call, so it still uses the original markers.
-                            If swTol.FitDisplayStyle = 1 Then
+                            If swTol.FitDisplayStyle = 2 Then
                                 codeO = ""
                                 codeE = ""
                             End If

@@ -505,10 +505,10 @@ Partial Module MDOutMain
                             GoTo nxtDim
                         End If
 
-                        ' These are exact comparisons, unlike the rounded jog tests in case 0.
-                        If (OldJogPnt(0) = 0) Then
+                        ' Rounded to 8 places, as the jog tests in case 0.
+                        If (Math.Round(OldJogPnt(0), 8) = 0) Then
                             ordDir = 1
-                        ElseIf (OldJogPnt(1) = 0) Then
+                        ElseIf (Math.Round(OldJogPnt(1), 8) = 0) Then
                             ordDir = 2
                         Else
                             ordDir = 3
@@ -588,6 +588,8 @@ Partial Module MDOutMain
                         baseDimPnt(1) = absText.y / scl
                         baseDimPntOff(0) = pnt6.x / scl
                         baseDimPntOff(1) = pnt6.y / scl
+                        ' This record's extra field is skipped whether getAngDimParm succeeds or not.
+                        dimReadAdd = dimReadAdd + 1
 
                         If getAngDimParm(dim_ii, angPnt, angPnts, angAbsPnts, flipLeader, swDim) Then
 
@@ -600,8 +602,6 @@ Partial Module MDOutMain
 
                             PutDefDimAttr(dimAttr)
                             PutDefDimFont(dim_ii, swDim)
-                            ' This extra field is skipped only when getAngDimParm succeeds.
-                            dimReadAdd = dimReadAdd + 1
 
                             ' jogStyle starts at 1 for each view and never returns to 1. The first
                             ' type-5 record is dropped: nothing is drawn, no block is added, and

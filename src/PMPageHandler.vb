@@ -168,10 +168,13 @@ Public Class PMPageHandler
     ''' <remarks></remarks>
     Public Function OnHelp() As Boolean Implements SolidWorks.Interop.swpublished.PropertyManagerPage2Handler9.OnHelp
 
-        ' Opens the API help in the Windows help viewer, with a newly created Form as its parent.
+        ' Opens the API help in the Windows help viewer, with a newly created Form as its parent,
+        ' disposed of once the help is shown.
         Dim URL As String
         URL = "http://help.solidworks.com/2016/English/api/sldworksapiprogguide/Welcome.htm"
-        System.Windows.Forms.Help.ShowHelp(New System.Windows.Forms.Form(), URL)
+        Using helpParent As New System.Windows.Forms.Form()
+            System.Windows.Forms.Help.ShowHelp(helpParent, URL)
+        End Using
         ' Returning True tells SOLIDWORKS the help was handled, so its default help is not shown
         ' as well.
         Return True

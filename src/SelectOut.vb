@@ -23,6 +23,22 @@ Function GetSelEntAttr(ByVal skObj As Object) As EntAttr
     GetSelEntAttr = attr
 End Function
 ''' <summary>
+''' The record of one segment in its sketch's list of lines, arcs or ellipses: records of recLen
+''' values whose start point is at 6 and end point at 9. The record whose points are the segment's,
+''' to 8 decimals, is copied out; when none is, the list itself (its first record) is returned.
+''' </summary>
+Function GetSegRecord(ByVal skList As Object, ByVal recLen As Integer, ByVal sp As SketchPoint, ByVal ep As SketchPoint) As Object
+    For r As Integer = 0 To UBound(skList) - recLen + 1 Step recLen
+        If Math.Round(skList(r + 6), 8) = Math.Round(sp.X, 8) And Math.Round(skList(r + 7), 8) = Math.Round(sp.Y, 8) And
+           Math.Round(skList(r + 9), 8) = Math.Round(ep.X, 8) And Math.Round(skList(r + 10), 8) = Math.Round(ep.Y, 8) Then
+            Dim rec(recLen - 1) As Object
+            Array.Copy(skList, r, rec, 0, recLen)
+            Return rec
+        End If
+    Next
+    Return skList
+End Function
+''' <summary>
 ''' Exports one selected sketch segment to the output database. Only lines, arcs, ellipses and
 ''' splines are written. viewPos is the view offset prepared by GetSelectEntities: elements 0 and 1
 ''' are already in millimeters and divided by the view scale.
@@ -53,10 +69,8 @@ Sub PutSketchEntity(ByVal skObj As SolidWorks.Interop.sldworks.SketchSegment, By
     Select Case selObjType
         Case swSketchLINE 'SketchLine; 0
             Dim skLine As SolidWorks.Interop.sldworks.SketchLine = CType(skObj, SolidWorks.Interop.sldworks.SketchLine)
-            ' The attribute array is read from the owning sketch's line list and not from this
-            ' segment, so every line in one sketch gets the attributes of that list's first
-            ' record.
-            segAttr = GetSelEntAttr(skSketch.GetLines2(1))
+            ' The attributes are those of this line's record in the owning sketch's line list.
+            segAttr = GetSelEntAttr(GetSegRecord(skSketch.GetLines2(1), 12, skLine.GetStartPoint2, skLine.GetEndPoint2))
 
             StartPoint = skLine.GetStartPoint2
             EndPoint = skLine.GetEndPoint2
@@ -73,9 +87,9 @@ Sub PutSketchEntity(ByVal skObj As SolidWorks.Interop.sldworks.SketchSegment, By
 
         Case swSketchARC 'SketchArc; 1
             Dim skArc As SolidWorks.Interop.sldworks.SketchArc = CType(skObj, SolidWorks.Interop.sldworks.SketchArc)
-            ' Like the line branch, the attributes come from the sketch's arc list and not from
-            ' this arc.
-            segAttr = GetSelEntAttr(skSketch.GetArcs2)
+            ' Like the line branch, the attributes come from this arc's record in the sketch's
+            ' arc list.
+            segAttr = GetSelEntAttr(GetSegRecord(skSketch.GetArcs2, 16, skArc.GetStartPoint2, skArc.GetEndPoint2))
 
             StartPoint = skArc.GetStartPoint2
             EndPoint = skArc.GetEndPoint2
@@ -87,9 +101,8 @@ Sub PutSketchEntity(ByVal skObj As SolidWorks.Interop.sldworks.SketchSegment, By
             sp1.x = StartPoint.X * 1000 : sp1.y = StartPoint.Y * 1000
             sp2.x = EndPoint.X * 1000 : sp2.y = EndPoint.Y * 1000
             cp.x = centerPoint.X * 1000 : cp.y = centerPoint.Y * 1000
-            ' ccw is fixed to True for every arc. The ellipse branch reads the rotation direction;
-            ' this branch does not.
-            ccw = True
+            ' As in the ellipse branch, only a negative rotation direction counts as clockwise.
+            ccw = IIf(skArc.GetRotationDir < 0, False, True)
 
             '★**************************************************************
             PutDbAttr(segAttr)
@@ -97,8 +110,8 @@ Sub PutSketchEntity(ByVal skObj As SolidWorks.Interop.sldworks.SketchSegment, By
 
         Case swSketchELLIPSE   'SketchEllipse; 2
             Dim skEllipse As SolidWorks.Interop.sldworks.SketchEllipse = CType(skObj, SolidWorks.Interop.sldworks.SketchEllipse)
-            ' The attributes come from the sketch's ellipse list and not from this ellipse.
-            segAttr = GetSelEntAttr(skSketch.GetEllipses3)
+            ' The attributes come from this ellipse's record in the sketch's ellipse list.
+            segAttr = GetSelEntAttr(GetSegRecord(skSketch.GetEllipses3, 22, skEllipse.GetStartPoint2, skEllipse.GetEndPoint2))
 
             StartPoint = skEllipse.GetStartPoint2
             EndPoint = skEllipse.GetEndPoint2

@@ -350,9 +350,9 @@ SkipFor:
                         dbld(1) = CDbl(TextPosn(1)) * 1000 - CDbl(swMathPt.ArrayData(1)) * 1000
 
 
-                        ' The size is the absolute Y of reference point 0, so -12.5 gives a radius
-                        ' of 12.5 and a diameter of 25.
-                        drx = Math.Abs(dblp(1))
+                        ' The size is the distance of reference point 0 from the centre, so 12.5
+                        ' gives a radius of 12.5 and a diameter of 25.
+                        drx = GetVecLen(dblp(0) - CDbl(swMathPt.ArrayData(0)) * 1000, dblp(1) - CDbl(swMathPt.ArrayData(1)) * 1000)
                         If swDispDim.Diametric Then
                             drx = drx * 2.0
                             ph = pDBObj.putDimnDiam(dblc, dbld, drx)

@@ -250,11 +250,11 @@ Namespace SolidWorks.Interop.swconst
         swTolMIN = 5
         swTolMAX = 6
         swTolMETRIC = 7
-        swTolFIT = 8
-        swTolFITWITHTOL = 9
-        swTolFITTOLONLY = 10
-        swTolBLOCK = 11
-        swTolGENERAL = 12
+        swTolFIT = 7
+        swTolFITWITHTOL = 8
+        swTolFITTOLONLY = 9
+        swTolBLOCK = 10
+        swTolGENERAL = 11
     End Enum
 
     Public Enum swTreeControlItemType_e

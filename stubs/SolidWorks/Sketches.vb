@@ -81,6 +81,10 @@ Namespace SolidWorks.Interop.sldworks
         Public Function GetRadius() As Double
             Return V("GetRadius")
         End Function
+
+        Public Function GetRotationDir() As Integer
+            Return V("GetRotationDir")
+        End Function
     End Class
 
     Partial Public Class SketchBlockDefinition

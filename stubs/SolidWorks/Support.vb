@@ -80,7 +80,7 @@ Namespace SolidWorks.Interop.sldworks
 
     Partial Public Class TableAnnotation
         ''' <summary>A cell's horizontal text justification, held as "CellTextHorizontalJustification(row,column)".</summary>
-        Default Public ReadOnly Property CellTextHorizontalJustification(row As Integer, column As Integer) As Integer
+        Public ReadOnly Property CellTextHorizontalJustification(row As Integer, column As Integer) As Integer
             Get
                 Return V("CellTextHorizontalJustification(" & row & "," & column & ")")
             End Get

@@ -30,9 +30,11 @@ Namespace SolidWorks.Interop.sldworks
             End Get
         End Property
 
+        ''' <summary>Selects the component; in a drawing, only with select data that names the view it is in.</summary>
         Public Function Select4(append As Object, data As Object, callout As Object) As Boolean
             Dim doc = OwnerDoc(Me)
             If doc Is Nothing Then Return False
+            If TypeOf doc Is DrawingDoc AndAlso (TryCast(data, SelectData)?.View Is Nothing) Then Return False
             If Not append Then doc.ClearSelection2(True)
             doc.SelectionManager.Selected.Add(Me)
             SldWorks.Log.Add("Select4 " & Name2)
@@ -339,11 +341,17 @@ Namespace SolidWorks.Interop.sldworks
             Return True
         End Function
 
+        ''' <summary>Selects a component by name; a drawing names it with its view, "Part-1@Drawing View1".</summary>
         Public Function SelectByID2(name As Object, type As Object, x As Object, y As Object, z As Object, append As Object, mark As Object, callout As Object, selectOption As Object) As Boolean
-            Dim comp = Descendants(Parent).OfType(Of Component2)().FirstOrDefault(Function(c) c.Name2 = CStr(name))
+            Dim compName = CStr(name), data As New SelectData()
+            If TypeOf Parent Is DrawingDoc AndAlso compName.Contains("@") Then
+                data.View = ViewNamed(Parent, compName.Substring(compName.LastIndexOf("@") + 1))
+                compName = compName.Substring(0, compName.LastIndexOf("@"))
+            End If
+            Dim comp = Descendants(If(CType(data.View, SwObject), Parent)).OfType(Of Component2)().FirstOrDefault(Function(c) c.Name2 = compName)
             SldWorks.Log.Add("SelectByID2 " & name & " " & type)
             If comp Is Nothing Then Return False
-            Return comp.Select4(append, Nothing, False)
+            Return comp.Select4(append, data, False)
         End Function
     End Class
 

@@ -1,3 +1,4 @@
+Imports MD3DOutMAddIn
 Imports DraftingApp
 Imports SolidWorks.Interop.sldworks
 Imports Xunit
@@ -96,12 +97,16 @@ Public Class DrawOutTests
         addin.drawOut()
 
         Dim doc = Assert.Single(DraftApplication.Documents)
-        Assert.Equal({"Line", "Arc", "Line"}, doc.DB.Entities.Select(Function(e) e.Kind))
+        Assert.Equal({"Line", "Arc", "Line", "Arc"}, doc.DB.Entities.Select(Function(e) e.Kind))
         AssertPoints({120, 20, 120, 60}, doc.DB.Entities(0))
         AssertPoints({200, 50, 220, 50, 200, 70}, doc.DB.Entities(1))
-        ' The line of the model view: its view offset (100, 120) / 0.5, and red from its sketch's list.
+        ' The line and the arc of the model view: its view offset (100, 120) / 0.5, and red from their
+        ' own records, the second of their sketch's lists; the arc runs clockwise.
         AssertPoints({200, 260, 300, 260}, doc.DB.Entities(2))
         Assert.Equal("2", doc.DB.Entities(2).Attr("Color"))
+        AssertPoints({300, 300, 300, 310, 310, 300}, doc.DB.Entities(3))
+        Assert.Equal({"10", "False"}, doc.DB.Entities(3).Values)
+        Assert.Equal("2", doc.DB.Entities(3).Attr("Color"))
         addin.DisconnectFromSW()
     End Sub
 
@@ -118,11 +123,13 @@ Public Class DrawOutTests
         AssertPoints({50, 50, 150, 50}, lines(0))
         AssertPoints({150, 50, 150, 70}, lines(1))
         AssertPoints({70, 70, 70, 100}, lines(2))
-        ' A layer per part name, and each part hidden, then shown alone for its output.
+        ' A layer per part name, and each part hidden, then shown alone for its output, then shown
+        ' again as it was before.
         Assert.Contains("3D-Base", doc.DB.LayerComments.Values)
         Assert.Contains("3D-Jaw", doc.DB.LayerComments.Values)
         Dim asked = SldWorks.Log.Skip(start).Where(Function(s) s.StartsWith("HideComponent2") OrElse s.StartsWith("ShowComponent2")).ToList()
-        Assert.Equal({"HideComponent2 Base-1", "HideComponent2 Jaw-1", "ShowComponent2 Base-1", "HideComponent2 Base-1", "ShowComponent2 Jaw-1", "HideComponent2 Jaw-1"}, asked)
+        Assert.Equal({"HideComponent2 Base-1", "HideComponent2 Jaw-1", "ShowComponent2 Base-1", "HideComponent2 Base-1", "ShowComponent2 Jaw-1", "HideComponent2 Jaw-1",
+                      "ShowComponent2 Base-1", "ShowComponent2 Jaw-1"}, asked)
         addin.DisconnectFromSW()
     End Sub
 
@@ -145,6 +152,30 @@ Public Class DrawOutTests
         Assert.EndsWith("(2/2)...", passes(0))
         Assert.EndsWith("(1/1)...", passes(1))
         addin.DisconnectFromSW()
+    End Sub
+
+    <Fact>
+    Public Sub PerPartGrouped_OnAViewWhoseTreeHoldsNoPart_RunsThroughTheViewsBlockSlots()
+        Dim path = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(path,
+"DrawingDoc ""Plate""
+  View Sheet1
+    ScaleRatio = [ 1 1 ]
+    GetXform = [ 0 0 1 ]
+  View ""Drawing View1""
+    GetXform = [ 0 0 1 ]
+    PartDoc ""plate.sldprt""
+      FeatureManager
+        TreeControlItem
+")
+        Utility.swAppObj = New SldWorks()
+        Utility.pDBObj = New DraftApplication().NewDocument().DB
+        Libraries.GetDrawObj(path)
+        IO.File.Delete(path)
+
+        ' layAMode 1 with the views grouped (gupMode 1): no part is output, and the seven slots stay.
+        MDOutMain.GetViewEntities(0, 1, 0, 1, New Double(2) {}, Nothing)
+        Assert.Equal(8, Utility.blkENumArry.Length)
     End Sub
 
 End Class

@@ -30,7 +30,9 @@ Public Class JobTests
         Dim note = Assert.Single(Ents(doc, "Text"))
         Assert.Equal("BRACKET", note.Values(0))
         AssertPoints({200, 60}, note)
-        AssertPoints({200, 100, 220, 100, 210, 120, 210, 120}, Assert.Single(Ents(doc, "DimnSstd")))
+        Dim dimn = Assert.Single(Ents(doc, "DimnSstd"))
+        AssertPoints({200, 100, 220, 100, 210, 120, 210, 120}, dimn)
+        Assert.Equal("2", dimn.Attr("Color"))   ' its own red, not the note's colour
         addin.DisconnectFromSW()
     End Sub
 
@@ -80,6 +82,17 @@ Public Class JobTests
         Dim shaft = DraftDB.ReadEntities(File.ReadAllLines("/tmp/drafts/shaft.mdg"))
         AssertPoints({100, 100, 180, 100}, shaft(0))
         Assert.Contains("SendMsgToUser2 example/mulProgOut/gear.slddrwが開けませんでした", LogSince(logStart))
+        addin.DisconnectFromSW()
+    End Sub
+
+    <Fact>
+    Public Sub MulProgOut_WithoutTheList_ConvertsNothingAndReturns()
+        Dim addin As MD3DOutMAddIn.MD3DOutMAddIn = Nothing
+        Host.Load(addin, "mulProgOut/mdoutopt.ini")
+        Dim job = Threading.Tasks.Task.Run(Sub() addin.mulProgOut())
+
+        Assert.True(job.Wait(20000), "mulProgOut did not return")
+        Assert.Empty(DraftApplication.Saved)
         addin.DisconnectFromSW()
     End Sub
 

@@ -17,6 +17,16 @@ Public Class LibrariesTests
     End Sub
 
     <Fact>
+    Public Sub GetMinMax3_SpansAVerticalOrHorizontalRunWhicheverWayItsFirstPointsGo()
+        Dim sp As Point3, ep As Point3
+        Libraries.getMinMax3({0, 0.04, 0, 0, 0, 0, 0, 0.02, 0}, 0, 3, sp, ep)
+        Assert.Equal({0.0, 0, 0, 40}, {sp.x, sp.y, ep.x, ep.y})
+
+        Libraries.getMinMax3({0.04, 0, 0, 0, 0, 0, 0.02, 0, 0}, 0, 3, sp, ep)
+        Assert.Equal({0.0, 0, 40, 0}, {sp.x, sp.y, ep.x, ep.y})
+    End Sub
+
+    <Fact>
     Public Sub GetEnvFileName_TakesTheFirstFolderOfTheTemplateListThatHoldsTheStyleFile()
         Dim first = Path.Combine(Path.GetTempPath(), "templatesA")
         Dim second = Path.Combine(Path.GetTempPath(), "templatesB")
