@@ -156,8 +156,8 @@ Public Class DrawOutTests
 
     <Fact>
     Public Sub PerPartGrouped_OnAViewWhoseTreeHoldsNoPart_RunsThroughTheViewsBlockSlots()
-        Dim path = IO.Path.GetTempFileName()
-        IO.File.WriteAllText(path,
+        Utility.pDBObj = New DraftApplication().NewDocument().DB
+        OpenDrawing(
 "DrawingDoc ""Plate""
   View Sheet1
     ScaleRatio = [ 1 1 ]
@@ -168,10 +168,6 @@ Public Class DrawOutTests
       FeatureManager
         TreeControlItem
 ")
-        Utility.swAppObj = New SldWorks()
-        Utility.pDBObj = New DraftApplication().NewDocument().DB
-        Libraries.GetDrawObj(path)
-        IO.File.Delete(path)
 
         ' layAMode 1 with the views grouped (gupMode 1): no part is output, and the seven slots stay.
         MDOutMain.GetViewEntities(0, 1, 0, 1, New Double(2) {}, Nothing)

@@ -39,6 +39,20 @@ Public Module Host
         Return sw
     End Function
 
+    ''' <summary>Opens a drawing given as text (stubs/SolidWorks/FORMAT.md) as the conversion jobs do; returns
+    ''' its first view.</summary>
+    Public Function OpenDrawing(text As String) As View
+        Dim path = System.IO.Path.GetTempFileName()
+        File.WriteAllText(path, text)
+        Try
+            MD3DOutMAddIn.Utility.swAppObj = New SldWorks()
+            MD3DOutMAddIn.Libraries.GetDrawObj(path)
+            Return MD3DOutMAddIn.Libraries.GetFstView()
+        Finally
+            File.Delete(path)
+        End Try
+    End Function
+
     ''' <summary>A document's live entities of a kind, in order.</summary>
     Public Function Ents(doc As DraftDocument, kind As String) As List(Of DraftEntity)
         Return doc.DB.Entities.Where(Function(e) e.Kind = kind AndAlso Not e.Deleted).ToList()
