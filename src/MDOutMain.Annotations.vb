@@ -7,7 +7,7 @@ Partial Module MDOutMain
     'Public Sub PutSFSymbol
     'Desc. : Abstract SFSymbols from view
     '**********
-    Public Sub PutSFSymbol(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutSFSymbol(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
         ' Each surface-finish symbol becomes one "SF" block built from its lines, arcs, arrowheads
         ' and non-empty texts. Each block is added to the view block when one is given.
         Dim swSFSymbol As SFSymbol = Nothing
@@ -140,8 +140,8 @@ Partial Module MDOutMain
             lWdRef = PutBlock(pLnIdx, "SF", dSrc, -1)
             ' The array is emptied before release, and a new one is made for the next symbol.
             Call pLnIdx.RemoveAll
-            If Not IsNothing(viweBlkObj) Then
-                Call AddBlockArray(viweBlkObj, lWdRef)
+            If Not IsNothing(viewBlkObj) Then
+                Call AddBlockArray(viewBlkObj, lWdRef)
             End If
             pLnIdx = Nothing
 
@@ -160,7 +160,7 @@ Partial Module MDOutMain
     'Public Sub PutCThread
     'Desc. : Abstract cosmetic threads from view
     '**********
-    Public Sub PutCThread(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutCThread(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
         ' Each arc in a cosmetic thread's display data is exported as a true arc or as a spline
         ' approximation. Either result goes into the view block when one is given.
         Dim swCThread As CThread = Nothing
@@ -308,8 +308,8 @@ Partial Module MDOutMain
                             dNewPntsCrd = Nothing
                         End If
 
-                        If Not IsNothing(viweBlkObj) Then
-                            Call AddBlockArray(viweBlkObj, lRval)
+                        If Not IsNothing(viewBlkObj) Then
+                            Call AddBlockArray(viewBlkObj, lRval)
                         End If
                         swRegArc = Nothing
                     Next
@@ -334,7 +334,7 @@ errorCatch:
     'Public Sub PutDowelSym
     'Desc. : Abstract dowel pin symbols from view
     '**********
-    Public Sub PutDowelSym(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutDowelSym(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
         ' Each dowel pin symbol is written from its annotation's display data: its lines, then its
         ' arcs, each added to the view block when one is given.
         Dim swDowelSym As DowelSymbol = Nothing
@@ -362,7 +362,7 @@ errorCatch:
                     dDst(0) = CDbl(pLine(7)) * 1000 / viewScaleRatio
                     dDst(1) = CDbl(pLine(8)) * 1000 / viewScaleRatio
                     lWdRef = PutLineAn(dSrc(0), dSrc(1), dDst(0), dDst(1), viewScaleRatio)
-                    Call AddBlockArray(viweBlkObj, lWdRef)
+                    Call AddBlockArray(viewBlkObj, lWdRef)
                 Next
                 For iat = 0 To swDispData.GetArcCount - 1
                     swArc = swDispData.GetArcAtIndex2(iat)
@@ -377,7 +377,7 @@ errorCatch:
                     dArcRad = Math.Sqrt((swSrcPt.x - swCntPt.x) ^ 2 + (swSrcPt.y - swCntPt.y) ^ 2)
                     lDefArc = swArc(16)
                     lWdRef = PutArcAn(swSrcPt, swDstPt, swCntPt, dArcRad, lDefArc, viewScaleRatio)
-                    Call AddBlockArray(viweBlkObj, lWdRef)
+                    Call AddBlockArray(viewBlkObj, lWdRef)
                 Next
             End If
             swDowelSym = swDowelSym.GetNext
@@ -392,9 +392,9 @@ errorCatch:
 
     '**********
     'Desc. : Create annotations of view
-    'Arg. : ByVal swAView As View, ByVal viewPos, ByVal viweBlkObj, ByVal viewSR As Double, ByVal baseSR As Double
+    'Arg. : ByVal swAView As View, ByVal viewPos, ByVal viewBlkObj, ByVal viewSR As Double, ByVal baseSR As Double
     '**********
-    Public Sub CreateAnnotations(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewSR As Double, ByVal baseSR As Double)
+    Public Sub CreateAnnotations(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewSR As Double, ByVal baseSR As Double)
         Dim edAnnTxtRelSR As Double
 
         'Texts
@@ -403,18 +403,18 @@ errorCatch:
         ' Texts and the other annotation exporters, including surface finishes and threads,
         ' receive baseSR as their scale ratio. Only center marks, center lines and dimensions also
         ' get viewSR.
-        PutTexts(swAView, viweBlkObj, edAnnTxtRelSR)
-        PutCenterMark(swAView, viewPos, viweBlkObj, viewSR, baseSR)
-        PutCenterLine(swAView, viewPos, viweBlkObj, viewSR, baseSR)
-        PutTableAnnotation(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutGtol(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutDatumTag(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutDatumTargetSym(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutDowelSym(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutMultiJogLeader(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutWeldSymbol(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutSFSymbol(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutCThread(swAView, viewPos, viweBlkObj, edAnnTxtRelSR)
-        PutDimensions(swAView, viweBlkObj, viewSR, baseSR)
+        PutTexts(swAView, viewBlkObj, edAnnTxtRelSR)
+        PutCenterMark(swAView, viewPos, viewBlkObj, viewSR, baseSR)
+        PutCenterLine(swAView, viewPos, viewBlkObj, viewSR, baseSR)
+        PutTableAnnotation(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutGtol(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutDatumTag(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutDatumTargetSym(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutDowelSym(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutMultiJogLeader(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutWeldSymbol(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutSFSymbol(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutCThread(swAView, viewPos, viewBlkObj, edAnnTxtRelSR)
+        PutDimensions(swAView, viewBlkObj, viewSR, baseSR)
     End Sub
 End Module

@@ -20,7 +20,7 @@ Partial Module MDOutMain
     ' 戻り値：なし
     ' 補　足：特に補足することもない、、のか!?
     ' ========================================================
-    Public Sub PutCenterMark(swAView As SolidWorks.Interop.sldworks.View, viewPos As Object, viweBlkObj As Object, viewSR As Double, baseSR As Double)
+    Public Sub PutCenterMark(swAView As SolidWorks.Interop.sldworks.View, viewPos As Object, viewBlkObj As Object, viewSR As Double, baseSR As Double)
         Dim swCmAnnot As SolidWorks.Interop.sldworks.Annotation = Nothing
         Dim swCM As SolidWorks.Interop.sldworks.CenterMark = Nothing
         Dim swEnty As SolidWorks.Interop.sldworks.Edge = Nothing
@@ -210,7 +210,7 @@ Partial Module MDOutMain
                         ' array is made for the next mark.
                         blkArr.RemoveAll()
                         ' With no view block object, the block stays standalone.
-                        If Not IsNothing(viweBlkObj) Then Call Libraries.AddBlockArray(viweBlkObj, iEnt) 'ブロックオブジェクトに入れる
+                        If Not IsNothing(viewBlkObj) Then Call Libraries.AddBlockArray(viewBlkObj, iEnt) 'ブロックオブジェクトに入れる
                     End If
                 Next
                 '----------2024-0928 ADD END
@@ -244,7 +244,7 @@ Partial Module MDOutMain
     ' 　　　：Double                  基本用紙だかの縮尺＝SheetScale
     ' 戻り値：なし
     ' ========================================================
-    Public Sub CreateCenterLine(swSkClin As Sketch, viewPos As Object, viweBlkObj As Object, viewSR As Double, baseSR As Double)
+    Public Sub CreateCenterLine(swSkClin As Sketch, viewPos As Object, viewBlkObj As Object, viewSR As Double, baseSR As Double)
         Dim i As Long
         Dim varType As Object
         Dim lineCnt As Long
@@ -295,7 +295,7 @@ Partial Module MDOutMain
                 ' block add are skipped.
                 If iEnt >= 0 Then
                     pDBObj.GetEntObjAt(iEnt).LType = iLTyp  '線種の変更
-                    If Not IsNothing(viweBlkObj) Then Call Libraries.AddBlockArray(viweBlkObj, iEnt) 'ブロックオブジェクトに入れる
+                    If Not IsNothing(viewBlkObj) Then Call Libraries.AddBlockArray(viewBlkObj, iEnt) 'ブロックオブジェクトに入れる
                 End If
             End If
 
@@ -303,7 +303,7 @@ Partial Module MDOutMain
         varType = Nothing
     End Sub
 
-    Public Sub PutCenterLine(swAView As SolidWorks.Interop.sldworks.View, viewPos As Object, viweBlkObj As Object, viewSR As Double, baseSR As Double)
+    Public Sub PutCenterLine(swAView As SolidWorks.Interop.sldworks.View, viewPos As Object, viewBlkObj As Object, viewSR As Double, baseSR As Double)
         Dim swModel As SolidWorks.Interop.sldworks.ModelDoc2 = Nothing
         Dim swCLSked As SolidWorks.Interop.sldworks.Sketch = Nothing
         Dim swFeat As SolidWorks.Interop.sldworks.Feature = Nothing
@@ -312,7 +312,7 @@ Partial Module MDOutMain
         ' referenced model.
         swCLSked = swAView.GetCenterLineSketch
 
-        If Not IsNothing(swCLSked) Then CreateCenterLine(swCLSked, viewPos, viweBlkObj, viewSR, baseSR)
+        If Not IsNothing(swCLSked) Then CreateCenterLine(swCLSked, viewPos, viewBlkObj, viewSR, baseSR)
 
         swModel = swAView.ReferencedDocument
         ' With no referenced document, only the view sketch is exported.
@@ -325,7 +325,7 @@ Partial Module MDOutMain
                     If swFeat.Visible = swVisibilityState_e.swVisibilityStateShown Then
                         If swFeat.GetTypeName2 = "ProfileFeature" Then
                             swCLSked = swFeat.GetSpecificFeature2
-                            If Not IsNothing(swCLSked) Then CreateCenterLine(swCLSked, viewPos, viweBlkObj, viewSR, baseSR)
+                            If Not IsNothing(swCLSked) Then CreateCenterLine(swCLSked, viewPos, viewBlkObj, viewSR, baseSR)
                         End If
                     End If
 
@@ -346,7 +346,7 @@ Partial Module MDOutMain
     ' 引　数：View                   swAView
     ' 戻り値：なし
     ' ========================================================
-    Public Sub PutTableAnnotation(swAView As SolidWorks.Interop.sldworks.View, viewPos As Object, viweBlkObj As Object, viewScaleRatio As Double)
+    Public Sub PutTableAnnotation(swAView As SolidWorks.Interop.sldworks.View, viewPos As Object, viewBlkObj As Object, viewScaleRatio As Double)
         Dim swTableA As SolidWorks.Interop.sldworks.TableAnnotation = Nothing
         Dim swCtrAnn As SolidWorks.Interop.sldworks.Annotation = Nothing
         Dim swTxtFmt As SolidWorks.Interop.sldworks.TextFormat = Nothing
@@ -588,7 +588,7 @@ Partial Module MDOutMain
             iEnt = Libraries.PutBlock(blkArr, swTableA.Title, dPos, -1)
             blkArr.RemoveAll()
             blkArr = Nothing
-            If Not IsNothing(viweBlkObj) Then Call Libraries.AddBlockArray(viweBlkObj, iEnt) 'ブロックオブジェクトに入れる
+            If Not IsNothing(viewBlkObj) Then Call Libraries.AddBlockArray(viewBlkObj, iEnt) 'ブロックオブジェクトに入れる
             swTxtFmt = Nothing
 
             swTableA = swTableA.GetNext

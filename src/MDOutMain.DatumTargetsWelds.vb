@@ -4,9 +4,9 @@ Imports SolidWorks.Interop.swconst
 Partial Module MDOutMain
     ''' <summary>
     ''' Walks every datum target symbol in the view. Each one becomes its own "DatumTarget" block.
-    ''' If viweBlkObj is Nothing, the block is still created but is not added to the view block.
+    ''' If viewBlkObj is Nothing, the block is still created but is not added to the view block.
     ''' </summary>
-    Public Sub PutDatumTargetSym(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object,
+    Public Sub PutDatumTargetSym(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object,
                                  ByVal viewScaleRatio As Double)
         Dim swADTRsym As SolidWorks.Interop.sldworks.DatumTargetSym = Nothing
         Dim swAnot As SolidWorks.Interop.sldworks.Annotation = Nothing
@@ -163,8 +163,8 @@ Partial Module MDOutMain
             ' next symbol's block.
             blkObj.RemoveAll()
 
-            If Not IsNothing(viweBlkObj) Then
-                Call AddBlockArray(viweBlkObj, ret)
+            If Not IsNothing(viewBlkObj) Then
+                Call AddBlockArray(viewBlkObj, ret)
             End If
             blkObj = Nothing
 
@@ -189,10 +189,10 @@ Partial Module MDOutMain
 
     ''' <summary>
     ''' Unlike datum targets and weld symbols, leader lines and arrowheads are added straight to
-    ''' viweBlkObj without a block of their own. If viweBlkObj is Nothing, they are created but not
+    ''' viewBlkObj without a block of their own. If viewBlkObj is Nothing, they are created but not
     ''' collected.
     ''' </summary>
-    Public Sub PutMultiJogLeader(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object,
+    Public Sub PutMultiJogLeader(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object,
                                  ByVal viewScaleRatio As Double)
         Dim swMultiJogLeader As SolidWorks.Interop.sldworks.MultiJogLeader = Nothing
         Dim swAnot As SolidWorks.Interop.sldworks.Annotation = Nothing
@@ -226,14 +226,14 @@ Partial Module MDOutMain
                 P3(0) = swLine(4) * 1000 / viewScaleRatio
                 P3(1) = swLine(5) * 1000 / viewScaleRatio
                 ret = PutLineAn(P2(0), P2(1), P3(0), P3(1), viewScaleRatio)
-                If Not IsNothing(viweBlkObj) Then
-                    Call AddBlockArray(viweBlkObj, ret)
+                If Not IsNothing(viewBlkObj) Then
+                    Call AddBlockArray(viewBlkObj, ret)
                 End If
             Next
             For i = 0 To ArrowHeadCount - 1
                 ret = PutArrowHead(swMultiJogLeader.GetArrowHeadAtIndex(i), swAnot, viewScaleRatio)
-                If Not IsNothing(viweBlkObj) Then
-                    Call AddBlockArray(viweBlkObj, ret)
+                If Not IsNothing(viewBlkObj) Then
+                    Call AddBlockArray(viewBlkObj, ret)
                 End If
             Next
 
@@ -251,7 +251,7 @@ Partial Module MDOutMain
     ''' Builds one "Weld" block per weld symbol from selected lines, triangles, peripheral arcs,
     ''' arrowheads and texts.
     ''' </summary>
-    Public Sub PutWeldSymbol(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object,
+    Public Sub PutWeldSymbol(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object,
                                  ByVal viewScaleRatio As Double)
         Dim swWeldSymbol As SolidWorks.Interop.sldworks.WeldSymbol = Nothing
         Dim swAnot As SolidWorks.Interop.sldworks.Annotation = Nothing
@@ -456,8 +456,8 @@ Partial Module MDOutMain
             ret = PutBlock(blkObj, "Weld", P0, -1)
             ' The array is emptied after each block, so the next weld symbol starts from nothing.
             blkObj.RemoveAll()
-            If Not IsNothing(viweBlkObj) Then
-                Call AddBlockArray(viweBlkObj, ret)
+            If Not IsNothing(viewBlkObj) Then
+                Call AddBlockArray(viewBlkObj, ret)
             End If
             blkObj = Nothing
 

@@ -1,7 +1,7 @@
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports SolidWorks.Interop.swdimxpert
-Imports MDOutUtility
+Imports MD3DOutMAddIn.Utility
 Partial Module MDOutMain
 
 #Region "Public Module"
@@ -11,7 +11,7 @@ Partial Module MDOutMain
     ''' Profile points are in mm offset by viewPos, while label positions are divided by the view
     ''' scale.
     ''' </summary>
-    Public Sub PutDetailCircle(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutDetailCircle(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
         Dim swDetCir As DetailCircle
         Dim swSketSeg As SketchSegment = Nothing
         Dim swText As TextFormat
@@ -128,7 +128,7 @@ Partial Module MDOutMain
     ''' Writes each break line of a broken view as arcs, lines or splines, grouped in one
     ''' "BreakLine" block per break line.
     ''' </summary>
-    Public Sub PutBreakLine(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutBreakLine(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
         Dim breaklineCount As Integer
         Dim sketchSegmentCount As Integer
         Dim breakLineInfo As Object = Nothing

@@ -4,7 +4,7 @@ Imports SolidWorks.Interop.swpublished
 Partial Module MDOutMain
 
     '------------------inc --------------------
-    Sub PutDimensions(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viweBlkObj As Object, ByVal viewSR As Double, ByVal baseSR As Double)
+    Sub PutDimensions(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewBlkObj As Object, ByVal viewSR As Double, ByVal baseSR As Double)
         ' Rebuilds every dimension of one drawing view in the target database. Positions come from
         ' two flat arrays that are read with moving cursors: dimReadAdd walks dimInfo and
         ' blkReadAdd walks allDisp. dispInfo supplies the live DisplayDimension objects and is
@@ -654,8 +654,8 @@ nxtDim:
 
                 ' The block list is updated only when a view block object is supplied. Continue
                 ' For above bypasses this step.
-                If Not IsNothing(viweBlkObj) Then
-                    Call AddBlockArray(viweBlkObj, cuBlkAdd)
+                If Not IsNothing(viewBlkObj) Then
+                    Call AddBlockArray(viewBlkObj, cuBlkAdd)
                 End If
 
                 swDim = Nothing

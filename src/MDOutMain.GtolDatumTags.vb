@@ -9,7 +9,7 @@ Partial Module MDOutMain
     ''' Copies every geometric-tolerance frame of the view into one "GTOL" block each. API
     ''' coordinates are multiplied by 1000 and divided by viewScaleRatio, e.g. 0.05 * 1000 / 2 = 25.
     ''' </summary>
-    Public Sub PutGtol(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutGtol(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
 
         Dim swAGtol As SolidWorks.Interop.sldworks.Gtol = Nothing
         Dim swFrames As Object = Nothing
@@ -233,8 +233,8 @@ Partial Module MDOutMain
             startBlock.RemoveAll()
             ' The new block joins the view block only when the view has one. Otherwise it stays on
             ' its own.
-            If Not IsNothing(viweBlkObj) Then
-                AddBlockArray(viweBlkObj, textCreate)
+            If Not IsNothing(viewBlkObj) Then
+                AddBlockArray(viewBlkObj, textCreate)
             End If
 
             startBlock = Nothing
@@ -262,7 +262,7 @@ Partial Module MDOutMain
     ''' Copies every datum symbol of the view into one "Datum" block each, using the same * 1000 /
     ''' viewScaleRatio scaling as PutGtol.
     ''' </summary>
-    Public Sub PutDatumTag(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutDatumTag(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
         Dim swDatumTag As SolidWorks.Interop.sldworks.DatumTag = Nothing
         Dim vObj As Object = Nothing
         Dim swTextPosition As Object = Nothing
@@ -459,8 +459,8 @@ Partial Module MDOutMain
             ' datum.
             startBlock.RemoveAll()
             ' The block joins the view block only when one exists.
-            If Not IsNothing(viweBlkObj) Then
-                AddBlockArray(viweBlkObj, textData)
+            If Not IsNothing(viewBlkObj) Then
+                AddBlockArray(viewBlkObj, textData)
             End If
             startBlock = Nothing
 

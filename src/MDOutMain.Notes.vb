@@ -9,7 +9,7 @@ Partial Module MDOutMain
     ''' Dispatches one note by kind: a compound note is written piece by piece, a BOM balloon as a
     ''' balloon or marker, and any other note as leader text or plain text.
     ''' </summary>
-    Public Sub PutSingleText(ByVal swAnn As Annotation, ByVal swNote As Note, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutSingleText(ByVal swAnn As Annotation, ByVal swNote As Note, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
         Dim namelen As Long
         Dim Name As String
 
@@ -47,10 +47,10 @@ Partial Module MDOutMain
                 namelen = pDBObj.putText(annPts, Name)
                 pts = Nothing
 
-                If Not IsNothing(viweBlkObj) Then
+                If Not IsNothing(viewBlkObj) Then
                     ' Pieces are collected into the caller's block only when a block object was
                     ' passed in.
-                    Libraries.AddBlockArray(viweBlkObj, namelen)
+                    Libraries.AddBlockArray(viewBlkObj, namelen)
                 End If
             Next
         ElseIf bBomNote Then
@@ -172,7 +172,7 @@ Partial Module MDOutMain
                 If bklnSty = 7 Then
                     namelen = pDBObj.putBaln2Ex(annRfPt2, annRfPt1, 0, lnrWid, lnrWid, items, itemNo)
                 ElseIf bklnSty = 0 Then
-                    PutLText(swNote, viewScaleRatio, viweBlkObj)
+                    PutLText(swNote, viewScaleRatio, viewBlkObj)
                 Else
                     namelen = pDBObj.putBalnEx(annRfPt2, annRfPt1, bstyp1, lnrWid, lnrWid, items)
                 End If
@@ -195,7 +195,7 @@ Partial Module MDOutMain
                     Case Is = 20
                         items = swNote.GetTextAtIndex(1)
                         itemNo = swNote.GetTextAtIndex(2)
-                        CreateAnnoText(swNote, viewScaleRatio, viweBlkObj)
+                        CreateAnnoText(swNote, viewScaleRatio, viewBlkObj)
                     Case Else
                         namelen = pDBObj.putMakrEx(annRfPt1, bstyp1, lnrWid, lnrWid, items)
                 End Select
@@ -203,8 +203,8 @@ Partial Module MDOutMain
 
             bomInfos = Nothing
 
-            If Not IsNothing(viweBlkObj) Then
-                Libraries.AddBlockArray(viweBlkObj, namelen)
+            If Not IsNothing(viewBlkObj) Then
+                Libraries.AddBlockArray(viewBlkObj, namelen)
             End If
         Else
             ' Any other note is written with its leader when it has at least one, and as plain
@@ -212,9 +212,9 @@ Partial Module MDOutMain
             nCount = swAnn.GetLeaderCount()
             leaderStyle = swAnn.GetLeaderStyle()
             If nCount > 0 Then
-                PutLText(swNote, viewScaleRatio, viweBlkObj)
+                PutLText(swNote, viewScaleRatio, viewBlkObj)
             Else
-                CreateAnnoText(swNote, viewScaleRatio, viweBlkObj)
+                CreateAnnoText(swNote, viewScaleRatio, viewBlkObj)
             End If
         End If
 
@@ -225,7 +225,7 @@ Partial Module MDOutMain
     ''' <summary>
     ''' Writes every note of the view in order. A view with no notes returns at once.
     ''' </summary>
-    Public Sub PutTexts(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viweBlkObj As Object, ByVal viewScaleRatio As Double)
+    Public Sub PutTexts(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
         Dim Name As String
 
         Dim dblSzes(0 To 1) As Double
@@ -245,7 +245,7 @@ Partial Module MDOutMain
         Do While Not IsNothing(swNote)
             swAnnotation = swNote.GetAnnotation
             If Not IsNothing(swAnnotation) Then
-                PutSingleText(swAnnotation, swNote, viweBlkObj, viewScaleRatio)
+                PutSingleText(swAnnotation, swNote, viewBlkObj, viewScaleRatio)
                 swAnnotation = Nothing
             End If
             swNote = swNote.GetNext

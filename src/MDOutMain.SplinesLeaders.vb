@@ -160,7 +160,7 @@ Function PutPolySplinesSC(viewPos As Object, _
                           vPolylines As Object, _
                           ByRef polyCount As Long, _
                           numPnts As Long, _
-                          ByVal viweBlkObj As Object, _
+                          ByVal viewBlkObj As Object, _
                           viewScaleRatio As Double _
                           ) As Long
 
@@ -232,9 +232,9 @@ Function PutPolySplinesSC(viewPos As Object, _
                                                   splnVrtArray, _
                                                   0 _
                                                   )
-            ' Each full chunk's index is added to viweBlkObj when one is given.
-            If Not IsNothing(viweBlkObj) Then
-                AddBlockArray(viweBlkObj, PutPolySplinesSC)
+            ' Each full chunk's index is added to viewBlkObj when one is given.
+            If Not IsNothing(viewBlkObj) Then
+                AddBlockArray(viewBlkObj, PutPolySplinesSC)
             End If
         Next
 
