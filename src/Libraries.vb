@@ -315,9 +315,9 @@ Module Libraries
         ' later view on the sheet is walked from its root component.
         If layMode = swViewLayerEnum.swViewLayerAll And swDocumentTypes_e.swDocASSEMBLY = vdType Then
             While Not (IsNothing(swView))
-                Dim nCmpID As DrawingComponent = Nothing
-                nCmpID = swView.RootDrawingComponent    '  At the top assembly level
-                Call ProcessDrawingComponent(nCmpID, nCmpID.Name)
+                Dim swRootComp As DrawingComponent = Nothing
+                swRootComp = swView.RootDrawingComponent    '  At the top assembly level
+                Call ProcessDrawingComponent(swRootComp, swRootComp.Name)
                 swView = swView.GetNextView()
             End While
         End If
@@ -362,18 +362,18 @@ Module Libraries
             If layerCount > 0 Then                                                      'レイヤーが存在している
                 layerList = swLayerMgr.GetLayerList()                                   'レイヤーリストの取得
                 If IsNothing(layerList) = False Then                                    'レイヤーリストが取得できていれば
-                    Dim conut As Integer
-                    conut = UBound(layerList) + 1
+                    Dim count As Integer
+                    count = UBound(layerList) + 1
                     ' layerCount now includes slot 0, "3D-No Layer", for entities without a layer.
                     ' Layer k of the list therefore sits at index k + 1 in orgLayer and
                     ' onoffLayer.
-                    layerCount = conut + 1
+                    layerCount = count + 1
                     ReDim orgLayer(layerCount)                                          'オリジナルレイヤー用配列の指定
                     ReDim onoffLayer(layerCount)                                        '表示・非表示保持用配列の指定
                     orgLayer(0) = "3D-No Layer"
                     onoffLayer(0) = 0
                     Dim nm As String                                                    'レイヤー名用変数
-                    For i As Integer = 0 To conut - 1
+                    For i As Integer = 0 To count - 1
                         nm = layerList(i)                                               'Layerインターフェースで使用するためのレイヤー名変数
                         swLayer = swLayerMgr.GetLayer(nm)                               'レイヤーインターフェース取得
                         orgLayer(i + 1) = "3D-" & swLayer.Name                          '図面のレイヤーに"3D-"という文字列を加える
@@ -864,57 +864,57 @@ Module Libraries
     End Function
     'デュアル寸法の精度を取得します
     Public Function GetDualPosValue(Type2 As Integer) As Long
-        Dim usdpMode As ModelDocExtension
-        usdpMode = swModel.Extension
+        Dim swModDocExt As ModelDocExtension
+        swModDocExt = swModel.Extension
         Select Case Type2
             Case MD3DIMTYPE.MD3_LINEARDIM
-                GetDualPosValue = usdpMode.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingLinearDimension)      ' Dual Dimension Display Setting
+                GetDualPosValue = swModDocExt.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingLinearDimension)      ' Dual Dimension Display Setting
             Case MD3DIMTYPE.MD3_ANGLEDIM
-                GetDualPosValue = usdpMode.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingAngleDimension)     ' Dual Dimension Display Setting
+                GetDualPosValue = swModDocExt.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingAngleDimension)     ' Dual Dimension Display Setting
             Case MD3DIMTYPE.MD3_RADDIM
-                GetDualPosValue = usdpMode.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingRadiusDimension)      ' Dual Dimension Display Setting
+                GetDualPosValue = swModDocExt.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingRadiusDimension)      ' Dual Dimension Display Setting
             Case MD3DIMTYPE.MD3_DIAMDIM
-                GetDualPosValue = usdpMode.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingDiameterDimension)      ' Dual Dimension Display Setting
+                GetDualPosValue = swModDocExt.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingDiameterDimension)      ' Dual Dimension Display Setting
             Case MD3DIMTYPE.MD3_ARCDIM
-                GetDualPosValue = usdpMode.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingArcLengthDimension)      ' Dual Dimension Display Setting
+                GetDualPosValue = swModDocExt.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingArcLengthDimension)      ' Dual Dimension Display Setting
             Case MD3DIMTYPE.MD3_CMFDIM
-                GetDualPosValue = usdpMode.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingChamferDimension)      ' Dual Dimension Display Setting
+                GetDualPosValue = swModDocExt.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingChamferDimension)      ' Dual Dimension Display Setting
             Case MD3DIMTYPE.MD3_ORDERDIM
-                GetDualPosValue = usdpMode.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingOrdinateDimension)      ' Dual Dimension Display Setting
+                GetDualPosValue = swModDocExt.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingOrdinateDimension)      ' Dual Dimension Display Setting
             Case Else
-                GetDualPosValue = usdpMode.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingDimension)      ' Dual Dimension Display Setting
+                GetDualPosValue = swModDocExt.GetUserPreferenceInteger(14, swUserPreferenceOption_e.swDetailingDimension)      ' Dual Dimension Display Setting
         End Select
     End Function
     'ロー小文字寸法の精度を取得します
     Public Function GetLowTextValue(Type2 As Integer) As Boolean
         Dim tValue As Boolean
-        Dim usltMode As ModelDocExtension
-        usltMode = swModel.Extension
+        Dim swModDocExt As ModelDocExtension
+        swModDocExt = swModel.Extension
         tValue = False
         ' Ordinate and any other types are not listed and always give False.
         Select Case Type2
             Case MD3DIMTYPE.MD3_LINEARDIM
-                If usltMode.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingLinearDimension) = 1 Then
+                If swModDocExt.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingLinearDimension) = 1 Then
                     tValue = True
                 End If
             Case MD3DIMTYPE.MD3_ANGLEDIM
-                If usltMode.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingAngleDimension) = 1 Then
+                If swModDocExt.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingAngleDimension) = 1 Then
                     tValue = True
                 End If
             Case MD3DIMTYPE.MD3_RADDIM
-                If usltMode.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingRadiusDimension) = 1 Then
+                If swModDocExt.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingRadiusDimension) = 1 Then
                     tValue = True
                 End If
             Case MD3DIMTYPE.MD3_DIAMDIM
-                If usltMode.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingDiameterDimension) = 1 Then
+                If swModDocExt.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingDiameterDimension) = 1 Then
                     tValue = True
                 End If
             Case MD3DIMTYPE.MD3_ARCDIM
-                If usltMode.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingArcLengthDimension) = 1 Then
+                If swModDocExt.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingArcLengthDimension) = 1 Then
                     tValue = True
                 End If
             Case MD3DIMTYPE.MD3_CMFDIM
-                If usltMode.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingChamferDimension) = 1 Then
+                If swModDocExt.GetUserPreferenceInteger(372, swUserPreferenceOption_e.swDetailingChamferDimension) = 1 Then
                     tValue = True
                 End If
         End Select
@@ -1384,7 +1384,7 @@ Module Libraries
     End Function
     '直線かどうか検索します
     Public Function IsStraight(vPolylines As Object, polyCount As Long, numPoint As Long) As Long
-        Dim tmpPoint1 As Point3, tmpPoint2 As Point3, retSpnt(2) As Double, retEpnt As Long, convCount As Long
+        Dim tmpPoint1 As Point3, tmpPoint2 As Point3, retSpnt(2) As Double, retAng As Long, convCount As Long
         ' Works on a copy of the cursor and checks each consecutive pair against the first point.
         ' Returns 0 if a later point coincides with the first, -1 at the first turn, and 1 when
         ' every pair tests 1 to 4. numPoint must be at least 2.
@@ -1394,15 +1394,15 @@ Module Libraries
         tmpPoint1 = GetPolyPoints(vPolylines, convCount)
         For jnd As Long = 2 To (numPoint - 1) Step 1
             tmpPoint2 = GetPolyPoints(vPolylines, convCount)
-            retEpnt = IsSameAng(tmpPoint1, tmpPoint2, retSpnt)
-            If retEpnt = 0 Then
+            retAng = IsSameAng(tmpPoint1, tmpPoint2, retSpnt)
+            If retAng = 0 Then
                 retSpnt = Nothing
                 retSpnt = Nothing
                 tmpPoint1 = Nothing
                 tmpPoint2 = Nothing
                 IsStraight = 0
                 Exit Function
-            ElseIf retEpnt = -1 Then
+            ElseIf retAng = -1 Then
                 retSpnt = Nothing
                 retSpnt = Nothing
                 tmpPoint1 = Nothing
@@ -1824,14 +1824,14 @@ Module Libraries
         baseP(0) = 0 : baseP(1) = 0
         baseP(0) = cirXform(9) * 1000 / baseSR
         baseP(1) = cirXform(10) * 1000 / baseSR
-        Dim typeDum As Integer, convTemp As Integer
+        Dim iOrder As Integer, convTemp As Integer
         ' cirParms(0) packs the dimension and the order, and cirParms(1) the control point count.
         ' Knots start at element 2 and number order + control points; order 4 with 7 points gives
         ' 11. Control points follow the knots with iDim values each, the fourth being the weight
         ' when iDim is 4.
-        DoubleIntConv.Unpack(cirParms(0), iDim, typeDum)
+        DoubleIntConv.Unpack(cirParms(0), iDim, iOrder)
         DoubleIntConv.Unpack(cirParms(1), numCPnt, convTemp)
-        numKnots = typeDum + numCPnt
+        numKnots = iOrder + numCPnt
         ReDim knArry(numKnots)
         ' Arrays are sized with the count as upper bound, one slot more than used. pntArry holds
         ' x,y pairs.
