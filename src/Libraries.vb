@@ -31,21 +31,13 @@ Module Libraries
         ' assigned only on success.
         swModel = swAppObj.ActiveDoc
         If IsNothing(swModel) Then
-            Dim msg As String
-            Dim lp As Short
-            msg = "出力する図面がありません。"
-            lp = 0
-            Call Utility.errMsgBox(msg, lp)
+            Call Utility.errMsgBox(ERRMSG4, 0)
             SetModelObj = Nothing
             Exit Function
         End If
         ' The Nothing check has to come first because GetType is called on swModel.
         If swDocumentTypes_e.swDocDRAWING <> swModel.GetType Then
-            Dim msg As String
-            Dim lp As Short
-            msg = "出力する図面がありません。"
-            lp = 0
-            Call Utility.errMsgBox(msg, lp)
+            Call Utility.errMsgBox(ERRMSG4, 0)
             SetModelObj = Nothing
             Exit Function
         End If
@@ -229,12 +221,10 @@ Module Libraries
             End If
             swComp = Nothing
 
-            Dim ntmp As Integer
             ' Drops the parent name and the separator after it, then makes the rest usable as a
             ' layer name. For example, parent "Top-1" has length 5, so "Top-1/Part-2" is cut from
             ' position 7 to "Part-2".
-            ntmp = Len(preLayerName) + 2
-            sLayerName = Mid(sLayerName, ntmp)
+            sLayerName = Mid(sLayerName, Len(preLayerName) + 2)
             sLayerName = Replace(sLayerName, "/", "_")
             sLayerName = Replace(sLayerName, "@", "_")
             ' The root is passed its own name as prefix, so nothing is left and no layer is
@@ -416,10 +406,8 @@ Module Libraries
         ' GetLayerStat 1.
         If IsNothing(pDBOtObj) = False Then                                             'SWXの場合
             For i2 = 1 To 255                                                           '汎用ビジュアルレイヤー番号開始～２５５
-                Dim condst = Nothing
                 comment = ""
-                condst = pDBAObj2.GetLayerCom(i2, comment)
-                If condst = 1 Then
+                If pDBAObj2.GetLayerCom(i2, comment) = 1 Then
                     ' Comments of two characters or fewer are ignored; the shortest name built
                     ' here, "3D-", has three.
                     If Len(comment) > 2 Then
@@ -454,9 +442,7 @@ Module Libraries
             Next
             maxC2 = 1
             For i2 = maxDLay + 1 To (maxDLay + 1 + maxC)
-                Dim condst2 = Nothing
-                condst2 = pDBAObj2.GetLayerStat(i2)
-                If condst2 = 1 Then
+                If pDBAObj2.GetLayerStat(i2) = 1 Then
                     maxC2 = 0
                 End If
             Next
