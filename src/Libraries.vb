@@ -708,7 +708,7 @@ Module Libraries
             lnStyle = GetLineTypeNum(swLayer.Style)         'ラインスタイル取得
             lnWidth = GetLineWidthNum(swLayer.Width)        '線幅取得─
         End If
-        GetLNumByName = CLng(Ret)
+        GetLNumByName = Ret
         swLayer = Nothing
     End Function
     'ポリライン属性解析
