@@ -200,7 +200,7 @@ Module Libraries
             swComp = swDrawComp.Component
             If Not IsNothing(swComp) Then
                 '非表示か？
-                If swComp.Visible = 0 Then
+                If swComp.Visible = swComponentVisibility_e.swComponentHidden Then
                     swComp = Nothing
                     Exit Sub      '非表示なので出力しない
                 End If
