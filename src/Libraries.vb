@@ -1383,13 +1383,11 @@ Module Libraries
             retAng = IsSameAng(tmpPoint1, tmpPoint2, retSpnt)
             If retAng = 0 Then
                 retSpnt = Nothing
-                retSpnt = Nothing
                 tmpPoint1 = Nothing
                 tmpPoint2 = Nothing
                 IsStraight = 0
                 Exit Function
             ElseIf retAng = -1 Then
-                retSpnt = Nothing
                 retSpnt = Nothing
                 tmpPoint1 = Nothing
                 tmpPoint2 = Nothing
@@ -1398,7 +1396,6 @@ Module Libraries
             End If
             tmpPoint1 = tmpPoint2
         Next
-        retSpnt = Nothing
         retSpnt = Nothing
         tmpPoint1 = Nothing
         tmpPoint2 = Nothing
@@ -1480,9 +1477,6 @@ Module Libraries
             sPnt(0) = tP3(0) * 0.001 + cPnt(0)
             sPnt(1) = tP3(1) * 0.001 + cPnt(1)
         End If
-        tP1 = Nothing
-        tP2 = Nothing
-        tP3 = Nothing
         tP1 = Nothing
         tP2 = Nothing
         tP3 = Nothing
@@ -1670,8 +1664,6 @@ Module Libraries
         stPnt(3) = tp2(1) - tp1(1) + ePnt.y
         tp1 = Nothing
         tp2 = Nothing
-        tp1 = Nothing
-        tp2 = Nothing
     End Sub
     '指定されたポイントで時計方向に回っているかを返します。
     Public Function GetClockWise(cp As Point3, vPolylines As Object, ByRef polyCount As Long) As Double
@@ -1744,7 +1736,6 @@ Module Libraries
         cmEp(0) = t11 * 1000 * mulCo + baseP(0)
         cmEp(1) = t12 * 1000 * mulCo + baseP(1)
         baseP = Nothing
-        baseP = Nothing
         edgeXform = Nothing
     End Sub
     'スプラインの変形行列を求める
@@ -1768,7 +1759,6 @@ Module Libraries
         cmEp(0) = t11 * 1000 * mulCo + baseP(0)
         cmEp(1) = t12 * 1000 * mulCo + baseP(1)
         baseP = Nothing
-        baseP = Nothing
         edgeXform = Nothing
         rowWk = Nothing
     End Sub
@@ -1785,7 +1775,6 @@ Module Libraries
         t13 = cirParms(0) * cirXform(2) + cirParms(1) * cirXform(5) + cirParms(2) * cirXform(8)
         cmCp(0) = t11 * 1000 * mulCo + baseP(0)
         cmCp(1) = t12 * 1000 * mulCo + baseP(1)
-        baseP = Nothing
         baseP = Nothing
         cirXform = Nothing
     End Sub
@@ -2056,9 +2045,6 @@ Module Libraries
         drawObj.RemoveAll()
         '       作成したブロックアレイから作成インデックス分移動
         AddBlockArray(blkObj, retEntity)
-        convTxt = Nothing
-        editP = Nothing
-        baseP = Nothing
         convTxt = Nothing
         editP = Nothing
         baseP = Nothing
