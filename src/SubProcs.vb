@@ -271,7 +271,7 @@ Module SubProcs
         ' The 0 to 1000 range matches the wrap-around in updatePB. pbMaxEnt is not reset here and
         ' must be set before updatePB runs.
         swPbObj.Start(0, 1000, "図面データ変換")
-        Dim dummy As Long = CLng(swPbObj.UpdateProgress(pbCount))
+        swPbObj.UpdateProgress(pbCount)
     End Sub
     ''' <summary>
     ''' The bar moves 20 units on every 51st call, or every 81st when pbMaxEnt exceeds 5000, and
@@ -299,7 +299,7 @@ Module SubProcs
             pbCount = 0
         End If
         updateMsg2(vName)
-        Dim dummy As Long = CLng(swPbObj.UpdateProgress(pbCount))
+        swPbObj.UpdateProgress(pbCount)
     End Sub
 
     Sub stopPB()
