@@ -787,11 +787,9 @@ Partial Public Class MD3DOutMAddIn
     ' DXf変換
     '
     Public Sub drawOutDxf()
-        Dim pFlag As Integer
-
         swAppObj = SwApp
         swAppObj.Visible = True
-        pFlag = ReadIniFile()
+        ReadIniFile()
 
         If StartMD() = False Then
             swAppObj = Nothing
@@ -1250,8 +1248,6 @@ Partial Public Class MD3DOutMAddIn
     End Function
 
     Public Sub DetachModelEventHandler(ByVal modDoc As ModelDoc2)
-        Dim docHandler As DocumentEventHandler = openDocs.Item(modDoc)
-
         openDocs.Remove(modDoc)
         modDoc = Nothing
     End Sub
