@@ -31,8 +31,8 @@ Partial Public Class MD3DOutMAddIn
         Dim sTitle As String
         Dim c As Long
         Dim dbObj As Object
-        Dim drwName As String
-        Dim compName As String
+        Dim envFile As String
+        Dim dimFile As String
         Dim result As Boolean
         Dim pos(2) As Double
         Dim dftLayer As Long
@@ -136,12 +136,12 @@ Partial Public Class MD3DOutMAddIn
             dbObj = mdAppObj.NewDocument
             pDBObj = dbObj.DB
         End If
-        drwName = ""
-        compName = ""
-        result = GetEnvFileName(drwName, compName)
+        envFile = ""
+        dimFile = ""
+        result = GetEnvFileName(envFile, dimFile)
         If result Then
-            pDBObj.ReadEnvStyleFile(drwName)
-            pDBObj.ReadDefStyleFile(compName)
+            pDBObj.ReadEnvStyleFile(envFile)
+            pDBObj.ReadDefStyleFile(dimFile)
         End If
 
         If aFlag = 0 Then
@@ -266,13 +266,13 @@ Partial Public Class MD3DOutMAddIn
         Dim aFlag As Integer
         Dim pFlag As Integer
         Dim modlName As String
-        Dim drwName As String
-        Dim compName As String
+        Dim envFile As String
+        Dim dimFile As String
         Dim isModel As ModelDoc2 = Nothing
         Dim c As Long
         Dim drwPath As String
         Dim envFlag As Boolean
-        Dim envDrwName As String
+        Dim drwSavePath As String
         Dim sTitle As String
         Dim pos(2) As Double
         Dim dftLayer As Long
@@ -319,9 +319,9 @@ Partial Public Class MD3DOutMAddIn
         startPB()
         c = mdAppObj.DocCount
 
-        drwName = ""
-        compName = ""
-        envFlag = GetEnvFileName(drwName, compName)
+        envFile = ""
+        dimFile = ""
+        envFlag = GetEnvFileName(envFile, dimFile)
 
         On Error Resume Next
 
@@ -331,12 +331,12 @@ Partial Public Class MD3DOutMAddIn
 
         drwPath = GetDrawName(5)
         ' The list file is read as Shift_JIS, two lines per model: the model to open, then the
-        ' path its drawing is saved to. If the last line has no partner, envDrwName is Nothing.
+        ' path its drawing is saved to. If the last line has no partner, drwSavePath is Nothing.
         ' A list that cannot be opened leaves the reader unset, and the loop is skipped.
         Dim reader As System.IO.StreamReader = New System.IO.StreamReader(drwPath, System.Text.Encoding.GetEncoding("Shift_JIS"))
         Do While Not IsNothing(reader) AndAlso reader.Peek() > -1
             modlName = reader.ReadLine
-            envDrwName = reader.ReadLine
+            drwSavePath = reader.ReadLine
             isModel = GetDrawObj(modlName)
             ' A model that GetDrawObj cannot return is skipped, but its pair of lines is still
             ' consumed.
@@ -349,8 +349,8 @@ Partial Public Class MD3DOutMAddIn
                 pDBObj = dbObj.DB
 
                 If envFlag Then
-                    pDBObj.ReadEnvStyleFile(drwName)
-                    pDBObj.ReadDefStyleFile(compName)
+                    pDBObj.ReadEnvStyleFile(envFile)
+                    pDBObj.ReadDefStyleFile(dimFile)
                 End If
 
                 ' c is still the count taken before the loop, so every model passes the same
@@ -397,7 +397,7 @@ Partial Public Class MD3DOutMAddIn
                     If entCount > 0 Then
                         pos(0) = 0#
                         pos(1) = 0#
-                        dbObj.SavePic(envDrwName, pos, False)
+                        dbObj.SavePic(drwSavePath, pos, False)
                     End If
                 End If
                 pDBObj.DefLayer = dftLayer
@@ -421,7 +421,7 @@ Partial Public Class MD3DOutMAddIn
                 FreeModelObj()
                 '****************************
             End If
-            envDrwName = ""
+            drwSavePath = ""
             modlName = ""
         Loop
         reader.Close()
@@ -455,8 +455,8 @@ Partial Public Class MD3DOutMAddIn
         Dim sTitle As String
         Dim c As Long
         Dim mdlObj As Object
-        Dim drwName As String
-        Dim compName As String
+        Dim envFile As String
+        Dim dimFile As String
         Dim result As Boolean
         Dim pos(2) As Double
         Dim dftLayer As Long
@@ -489,12 +489,12 @@ Partial Public Class MD3DOutMAddIn
         ' Always a new document; no ini options apply to sections.
         mdlObj = mdAppObj.NewDocument
         pDBObj = mdlObj.DB
-        drwName = ""
-        compName = ""
-        result = GetEnvFileName(drwName, compName)
+        envFile = ""
+        dimFile = ""
+        result = GetEnvFileName(envFile, dimFile)
         If result Then
-            pDBObj.ReadEnvStyleFile(drwName)
-            pDBObj.ReadDefStyleFile(compName)
+            pDBObj.ReadEnvStyleFile(envFile)
+            pDBObj.ReadDefStyleFile(dimFile)
         End If
         setActiveMD()
         dftLayer = pDBObj.DefLayer()
@@ -579,8 +579,8 @@ Partial Public Class MD3DOutMAddIn
         Dim workFlag As Integer
         Dim dbObj As Object
         Dim vwDoc As Object
-        Dim drwName As String
-        Dim compName As String
+        Dim envFile As String
+        Dim dimFile As String
         Dim result As Boolean
         Dim pos(2) As Double
         Dim dftLayer As Long
@@ -665,12 +665,12 @@ Partial Public Class MD3DOutMAddIn
             addMode = 0
         End If
 
-        drwName = ""
-        compName = ""
-        result = GetEnvFileName(drwName, compName)
+        envFile = ""
+        dimFile = ""
+        result = GetEnvFileName(envFile, dimFile)
         If result Then
-            pDBObj.ReadEnvStyleFile(drwName)
-            pDBObj.ReadDefStyleFile(compName)
+            pDBObj.ReadEnvStyleFile(envFile)
+            pDBObj.ReadDefStyleFile(dimFile)
         End If
 
         If aFlag = 1 Then
