@@ -1108,20 +1108,20 @@ Partial Public Class MD3DOutMAddIn
 
         'Add sub-menu to part popup menu
         frame = iSwApp.Frame()
-        bRet = frame.AddMenuPopupIcon3(1, 2, "third-party context-sensitive", addinID, "PopupCallbackFunction", "PopupEnable", "", cmdGroup.MainIconList)
+        bRet = frame.AddMenuPopupIcon3(swDocumentTypes_e.swDocPART, swSelectType_e.swSelFACES, "third-party context-sensitive", addinID, "PopupCallbackFunction", "PopupEnable", "", cmdGroup.MainIconList)
 
         'First call RegisterThirdPartyPopupMenu and then use returned value "registerID" in AddItemToThirdPartyPopupMenu2
         registerID = iSwApp.RegisterThirdPartyPopupMenu()
 
         'Add sub-menu items
-        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, 1, "Menu Break", addinID, "", "", "", "", "", 1)
+        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, swDocumentTypes_e.swDocPART, "Menu Break", addinID, "", "", "", "", "", 1)
 
-        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, 1, "Test1", addinID, "TestCallback", "EnableTest", "", "Test1", icons(0), 0)
+        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, swDocumentTypes_e.swDocPART, "Test1", addinID, "TestCallback", "EnableTest", "", "Test1", icons(0), 0)
 
-        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, 1, "Test4", addinID, "TestCallback", "EnableTest", "", "Test4", icons(0), 0)
-        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, 1, "separator", addinID, "", "", "", "", "", 2)
-        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, 1, "Test5", addinID, "TestCallback", "EnableTest", "", "Test5", icons(0), 0)
-        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, 1, "", addinID, "TestCallback", "EnableTest", "", "NoOp", icons(0), 0)
+        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, swDocumentTypes_e.swDocPART, "Test4", addinID, "TestCallback", "EnableTest", "", "Test4", icons(0), 0)
+        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, swDocumentTypes_e.swDocPART, "separator", addinID, "", "", "", "", "", 2)
+        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, swDocumentTypes_e.swDocPART, "Test5", addinID, "TestCallback", "EnableTest", "", "Test5", icons(0), 0)
+        bRet = iSwApp.AddItemToThirdPartyPopupMenu2(registerID, swDocumentTypes_e.swDocPART, "", addinID, "TestCallback", "EnableTest", "", "NoOp", icons(0), 0)
 
         thisAssembly = Nothing
     End Sub
