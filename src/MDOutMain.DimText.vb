@@ -2,7 +2,7 @@ Imports SolidWorks.Interop.sldworks
 
 Partial Module MDOutMain
 
-#Region "5. Modify Dimensions"
+#Region "Modify Dimensions"
     Public Sub ReplaceDimText(ByVal index As Integer, ByVal entIndex As Integer,
                               ByVal chNum As Integer, ByVal txtPnt() As Double, ByVal isDual As Boolean, ByVal isLeader As Boolean,
                               ByVal dimPrec As Integer,
