@@ -1,4 +1,5 @@
 Imports SolidWorks.Interop.sldworks
+Imports SolidWorks.Interop.swconst
 
 Partial Module MDOutMain
 
@@ -155,7 +156,7 @@ Partial Module MDOutMain
             If swDispDim.Foreshortened Or GetIsBroken() Or GetIsModelBreak() Then
                 premTxt = valOut.ToString
                 If symFitMark = 0 Then
-                    If swTol.Type = 3 Then premTxt = GetPremStr(valOut, primDimPrec)
+                    If swTol.Type = swTolType_e.swTolLIMIT Then premTxt = GetPremStr(valOut, primDimPrec)
                 ElseIf symFitMark = 1 Then
                     premTxt = GetPremStr(valOut, primDimPrec)
                 End If
@@ -197,13 +198,13 @@ Partial Module MDOutMain
                 VaBiTxt = GetTolStr(dualTolMin, altTolPrec, dbVaBiTx)
 
                 Select Case swTol.Type
-                    Case 1 ' Basic
+                    Case swTolType_e.swTolBASIC ' Basic
                         premTxt = codeA & premTxt
                         dualTxt = codeA & dualTxt
-                    Case 2 ' Bilateral
+                    Case swTolType_e.swTolBILAT ' Bilateral
                         pTolTxt = codeU & dbVaMaTx & codeL & codeD & dbVaMiTx & codeC
                         dualTolTxt = codeU & dbVaBaTx & codeL & codeD & dbVaBiTx & codeC
-                    Case 3 ' Limit
+                    Case swTolType_e.swTolLIMIT ' Limit
                         ' Limit text replaces the value with two stacked limits, e.g. value 10,
                         ' max 0.1 and min -0.05 give 10.1 over 9.95. Any basic or literal text
                         ' already in premTxt is lost.
@@ -213,16 +214,16 @@ Partial Module MDOutMain
                         VaBaTxt = GetTolStr(dualValOut + dualTolMax, altTolPrec, dbVaBaTx)
                         VaBiTxt = GetTolStr(dualValOut + dualTolMin, altTolPrec, dbVaBiTx)
                         dualTxt = VaBaTxt & codeN & VaBiTxt & codeC
-                    Case 4 ' Symmetric
+                    Case swTolType_e.swTolSYMMETRIC ' Symmetric
                         pTolTxt = "±" & VaMaTxt
                         dualTolTxt = "±" & VaBaTxt
-                    Case 5 ' Min
+                    Case swTolType_e.swTolMIN ' Min
                         premTxt = premTxt & " min."
                         dualTxt = dualTxt & " min."
-                    Case 6 ' Max
+                    Case swTolType_e.swTolMAX ' Max
                         premTxt = premTxt & " max."
                         dualTxt = dualTxt & " max."
-                    Case 7 ' Fit
+                    Case swTolType_e.swTolFIT ' Fit
                         swFit = swTol.GetHoleFitValue
                         swShrFit = swTol.GetShaftFitValue
                         If swTol.FitDisplayStyle = 1 Or swTol.FitDisplayStyle = 2 Then
@@ -255,7 +256,7 @@ Partial Module MDOutMain
                             End If
                         End If
 
-                    Case 8 ' Fit with tolerance
+                    Case swTolType_e.swTolFITWITHTOL ' Fit with tolerance
                         swFit = swTol.GetHoleFitValue
                         swShrFit = swTol.GetShaftFitValue
                         ' Fit codes are added to the value text, while the numeric tolerance goes
@@ -297,12 +298,12 @@ Partial Module MDOutMain
                             End If
                         End If
 
-                    Case 9 ' Fit tolerance only
+                    Case swTolType_e.swTolFITTOLONLY ' Fit tolerance only
                         premTxt = premTxt & codeU & dbVaMaTx & codeL & codeD & dbVaMiTx & codeC
                         dualTxt = dualTxt & codeU & dbVaBaTx & codeL & codeD & dbVaBiTx & codeC
-                    Case 0 ' None
-                    Case 10
-                    Case 11
+                    Case swTolType_e.swTolNONE ' None
+                    Case swTolType_e.swTolBLOCK
+                    Case swTolType_e.swTolGENERAL
                 End Select
 
                 ' The degree sign goes between the value and its tolerance. It is only added when
@@ -395,7 +396,7 @@ Partial Module MDOutMain
                 ' The second setting becomes 0 for limit text or symFitMark 1, and 1 for other
                 ' nonzero symFitMark. Otherwise it keeps the value just read from the entity.
                 If symFitMark = 0 Then
-                    If swTol.Type = 3 Then
+                    If swTol.Type = swTolType_e.swTolLIMIT Then
                         Call objAs.SetDimEtc(dimPrec, 0)
                     Else
                         Call objAs.SetDimEtc(dimPrec, dimVal2)
