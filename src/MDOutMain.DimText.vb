@@ -345,8 +345,8 @@ Partial Module MDOutMain
                 End If
                 If swDispDim.ShowParenthesis = True Then premTxt = "(" & premTxt & ")"
                 ' codeK is added after the parentheses so it stays outside them.
-                If swDispDim.Type2 = 4 Then premTxt = codeK & premTxt
-                If swDispDim.Type2 = 2 Or swDispDim.Type2 = 3 Or swDispDim.Type2 = 4 Then
+                If swDispDim.Type2 = MD3DIMTYPE.MD3_ARCDIM Then premTxt = codeK & premTxt
+                If swDispDim.Type2 = MD3DIMTYPE.MD3_LINEARDIM Or swDispDim.Type2 = MD3DIMTYPE.MD3_ANGLEDIM Or swDispDim.Type2 = MD3DIMTYPE.MD3_ARCDIM Then
                     offsetText = swDispDim.OffsetText
                     If offsetText And textCount > 0 Then
                         txtPos = swDimData.GetTextPositionAtIndex(0)
@@ -367,7 +367,7 @@ Partial Module MDOutMain
 
                     swAnnot = swDispDim.GetAnnotation
                 End If
-                If swDispDim.Type2 = 5 Then
+                If swDispDim.Type2 = MD3DIMTYPE.MD3_RADDIM Then
                     If swDispDim.GetBrokenLeader2 = 2 Then
                         ' Reference position 0 or 1 selects direction 2, anything else selects 1.
                         ' The second call then applies ldrTDir to the same entity.
@@ -443,7 +443,7 @@ Partial Module MDOutMain
 
                 ' Chained linear dimensions force the first arrow to style 0, and their text is
                 ' moved with mode 2 and direction 1.
-                If swDispDim.DisplayAsChain And swDispDim.Type2 = 1 Then
+                If swDispDim.DisplayAsChain And swDispDim.Type2 = MD3DIMTYPE.MD3_ORDERDIM Then
                     arrowStyleR = 0
                     Call objAs.SetDimTm(arrowStyleR, arrowStyleT, aAndst)
                     Call pDBObj.CmdChxDimTxPosAt(entIndex, 2, 1, txtPnt, 1)
