@@ -352,8 +352,8 @@ Partial Module MDOutMain
                         txtPos = swDimData.GetTextPositionAtIndex(0)
                         ' Positions come in metres and are converted to millimetres in target
                         ' scale, e.g. 0.05 with markOut 2 gives 25. txtP(2) stays 0.
-                        txtP(0) = CDbl((txtPos(0) * 1000) / markOut)
-                        txtP(1) = CDbl((txtPos(1) * 1000) / markOut)
+                        txtP(0) = (txtPos(0) * 1000) / markOut
+                        txtP(1) = (txtPos(1) * 1000) / markOut
                         Call pDBObj.CmdChxDimTxPosAt(entIndex, 3, 1, txtP, ldrTDir)
                         txtPos = Nothing
                     End If

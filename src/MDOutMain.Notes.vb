@@ -153,7 +153,7 @@ Partial Module MDOutMain
 
             ' The typeface comes from the first text format. It is used only when useFont is 1,
             ' and a fixed font name is used otherwise.
-            Dim tfctString As String = CType(swAnn.GetTextFormat(0), TextFormat).TypeFaceName
+            Dim tfctString As String = swAnn.GetTextFormat(0).TypeFaceName
 
             If useFont = 1 Then
                 pDBObj.SetDefPFont(tfctString)
