@@ -1,5 +1,6 @@
 Option Explicit On
 Imports SolidWorks.Interop.sldworks
+Imports SolidWorks.Interop.swconst
 Partial Module MDOutMain
 ''' <summary>
 ''' Points are read with a stride of three and only the first two values are used. Each is
@@ -281,9 +282,9 @@ Function PutAnnoLeader(ldrObj As Object, ldrStyle As Long, swAnn As Annotation, 
     dbIndex = -1
     ' Style 6149 is handled exactly like style 1.
     If ldrStyle = 6149 Then
-        ldrStyle = 1
+        ldrStyle = swLeaderStyle_e.swSTRAIGHT
     End If
-    If ldrStyle = 1 Or ldrStyle = 3 Then
+    If ldrStyle = swLeaderStyle_e.swSTRAIGHT Or ldrStyle = swLeaderStyle_e.swLS_SMART Then
         ' The first point read is written last, so the line runs from the second point read back
         ' to the first.
         EndPoint = GetPolyPoints(ldrObj, numOfPnts)
@@ -294,7 +295,7 @@ Function PutAnnoLeader(ldrObj As Object, ldrStyle As Long, swAnn As Annotation, 
         poss(3) = EndPoint.y / viewScaleRatio
         PutAnnotDbAttr(swAnn)
         dbIndex = pDBObj.putLlin(poss, 2)
-    ElseIf ldrStyle = 2 Then
+    ElseIf ldrStyle = swLeaderStyle_e.swBENT Then
         ' Six values mean two points, written as a two-point line. Anything else is read as three
         ' points.
         If UBound(ldrObj) = 5 Then
