@@ -14,10 +14,8 @@ Partial Module MDOutMain
         Dim tAng As Double
         Dim tDatas(4) As Double
         Dim tTFont As String
-        Dim lRtn As Long
         Dim lLeader As Long
         Dim lLeaderStyle As Long
-        Dim lSpec As Integer
 
         ' Values from the SOLIDWORKS API are in metres and are scaled to millimetres. For example,
         ' 0.0035 becomes 3.5.
@@ -67,12 +65,11 @@ Partial Module MDOutMain
 
         ' All defaults are set before putText so the text is written with them.
         Call pDBObj.SetDefJust(tJust)
-        lSpec = pDBObj.SetDefTCspec(tChrH, tChrW, tSpacing, tChrSpacing, tAng)
+        pDBObj.SetDefTCspec(tChrH, tChrW, tSpacing, tChrSpacing, tAng)
         If Not IsNothing(swAnn) Then
             Call PutAnnotDbAttr(swAnn)
         End If
-        lRtn = pDBObj.putText(tCp, sText)
-        CreateText = lRtn
+        CreateText = pDBObj.putText(tCp, sText)
     End Function
 
     Function CreateAnnoText(ByVal swNote As SolidWorks.Interop.sldworks.Note, ByVal viewScaleRatio As Double, _
@@ -176,9 +173,7 @@ Partial Module MDOutMain
         Dim tTFont As String
         Dim swTextFormat As SolidWorks.Interop.sldworks.TextFormat = Nothing
         Dim swLeader = Nothing
-        Dim lText As Long
         Dim lAng As Double
-        Dim lAng2 As Long
 
         ReDim tTa(2)
         ReDim tTb(2)
@@ -251,7 +246,7 @@ Partial Module MDOutMain
                             ' For a bent leader, the first leader and the symbol-replaced text are
                             ' written together as one entity. Any further leaders are drawn as
                             ' separate lines.
-                            lText = pDBObj.putLtex(tTb, tTa, jTp, mText)
+                            pDBObj.putLtex(tTb, tTa, jTp, mText)
                         Else
                             tTa(0) = swLeader(0) * 1000 / viewScaleRatio
                             tTa(1) = swLeader(1) * 1000 / viewScaleRatio
@@ -262,11 +257,11 @@ Partial Module MDOutMain
                             jTp(1) = (Sin(lAng) * mText.Length * tChrW) + tTa(1)
                             ' For a smart leader, the first leader is drawn and then the note text
                             ' is written once through CreateAnnoText.
-                            lAng2 = PutAnnoLeader(swLeader, lLeaderStyle, swAnn, viewScaleRatio)
-                            lText = CreateAnnoText(swNote, viewScaleRatio, blkObj)
+                            PutAnnoLeader(swLeader, lLeaderStyle, swAnn, viewScaleRatio)
+                            CreateAnnoText(swNote, viewScaleRatio, blkObj)
                         End If
                     Else
-                        lAng2 = PutAnnoLeader(swLeader, lLeaderStyle, swAnn, viewScaleRatio)
+                        PutAnnoLeader(swLeader, lLeaderStyle, swAnn, viewScaleRatio)
                     End If
                     swLeader = Nothing
                 Next i
@@ -275,10 +270,10 @@ Partial Module MDOutMain
                 ' written once.
                 For i = 0 To lLeaderCount - 1
                     swLeader = swNote.GetLeaderAtIndex(i)
-                    lAng2 = PutAnnoLeader(swLeader, lLeaderStyle, swAnn, viewScaleRatio)
+                    PutAnnoLeader(swLeader, lLeaderStyle, swAnn, viewScaleRatio)
                     swLeader = Nothing
                 Next i
-                lText = CreateAnnoText(swNote, viewScaleRatio, blkObj)
+                CreateAnnoText(swNote, viewScaleRatio, blkObj)
             End If
         End If
         Erase ta
