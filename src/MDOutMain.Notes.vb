@@ -10,7 +10,7 @@ Partial Module MDOutMain
     ''' balloon or marker, and any other note as leader text or plain text.
     ''' </summary>
     Public Sub PutSingleText(ByVal swAnn As Annotation, ByVal swNote As Note, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
-        Dim namelen As Long
+        Dim dbIndex As Long
         Dim Name As String
 
         Dim annPts(2) As Double
@@ -44,13 +44,13 @@ Partial Module MDOutMain
                 ' The annotation's attributes are set again before every piece, so each written
                 ' text carries them.
                 Libraries.PutAnnotDbAttr(swAnn)
-                namelen = pDBObj.putText(annPts, Name)
+                dbIndex = pDBObj.putText(annPts, Name)
                 pts = Nothing
 
                 If Not IsNothing(viewBlkObj) Then
                     ' Pieces are collected into the caller's block only when a block object was
                     ' passed in.
-                    Libraries.AddBlockArray(viewBlkObj, namelen)
+                    Libraries.AddBlockArray(viewBlkObj, dbIndex)
                 End If
             Next
         ElseIf bBomNote Then
@@ -170,11 +170,11 @@ Partial Module MDOutMain
                 annRfPt1(0) = annRfPt1(0) / viewScaleRatio
                 annRfPt1(1) = annRfPt1(1) / viewScaleRatio
                 If bklnSty = 7 Then
-                    namelen = pDBObj.putBaln2Ex(annRfPt2, annRfPt1, 0, lnrWid, lnrWid, items, itemNo)
+                    dbIndex = pDBObj.putBaln2Ex(annRfPt2, annRfPt1, 0, lnrWid, lnrWid, items, itemNo)
                 ElseIf bklnSty = 0 Then
                     PutLText(swNote, viewScaleRatio, viewBlkObj)
                 Else
-                    namelen = pDBObj.putBalnEx(annRfPt2, annRfPt1, bstyp1, lnrWid, lnrWid, items)
+                    dbIndex = pDBObj.putBalnEx(annRfPt2, annRfPt1, bstyp1, lnrWid, lnrWid, items)
                 End If
                 lndr = Nothing
             Else
@@ -187,24 +187,24 @@ Partial Module MDOutMain
                     Case Is = 7
                         items = swNote.GetTextAtIndex(1)
                         itemNo = swNote.GetTextAtIndex(2)
-                        namelen = pDBObj.putMakr2Ex(annRfPt1, 0, lnrWid, lnrWid, items, itemNo)
+                        dbIndex = pDBObj.putMakr2Ex(annRfPt1, 0, lnrWid, lnrWid, items, itemNo)
                     Case Is = 19
                         items = swNote.GetTextAtIndex(1)
                         itemNo = swNote.GetTextAtIndex(2)
-                        namelen = pDBObj.putMakr2Ex(annRfPt1, 6, lnrWid, lnrWid, items, itemNo)
+                        dbIndex = pDBObj.putMakr2Ex(annRfPt1, 6, lnrWid, lnrWid, items, itemNo)
                     Case Is = 20
                         items = swNote.GetTextAtIndex(1)
                         itemNo = swNote.GetTextAtIndex(2)
                         CreateAnnoText(swNote, viewScaleRatio, viewBlkObj)
                     Case Else
-                        namelen = pDBObj.putMakrEx(annRfPt1, bstyp1, lnrWid, lnrWid, items)
+                        dbIndex = pDBObj.putMakrEx(annRfPt1, bstyp1, lnrWid, lnrWid, items)
                 End Select
             End If
 
             bomInfos = Nothing
 
             If Not IsNothing(viewBlkObj) Then
-                Libraries.AddBlockArray(viewBlkObj, namelen)
+                Libraries.AddBlockArray(viewBlkObj, dbIndex)
             End If
         Else
             ' Any other note is written with its leader when it has at least one, and as plain
@@ -288,7 +288,7 @@ Partial Module MDOutMain
         Dim X1Y1Points(0 To 2) As Double
         Dim X2Y2Points(0 To 2) As Double
 
-        Dim namelen As Long
+        Dim dbIndex As Long
         Dim pntVal1 As New Point3
         Dim pntVal2 As New Point3
         Dim pntVal3 As New Point3
@@ -316,8 +316,8 @@ Partial Module MDOutMain
                     X2Y2Points(0) = (Arobj(7) * 1000) / viewScaleRatio
                     X2Y2Points(1) = (Arobj(8) * 1000) / viewScaleRatio
                     PutAnnotDbAttr(swAnn)
-                    namelen = PutLineAn(X1Y1Points(0), X1Y1Points(1), X2Y2Points(0), X2Y2Points(1), viewScaleRatio)
-                    AddBlockArray(viewBlkObj, namelen)
+                    dbIndex = PutLineAn(X1Y1Points(0), X1Y1Points(1), X2Y2Points(0), X2Y2Points(1), viewScaleRatio)
+                    AddBlockArray(viewBlkObj, dbIndex)
                     Arobj = Nothing
                 Next any
             End If
@@ -325,8 +325,8 @@ Partial Module MDOutMain
             arrcount = swDisplayData.GetArrowHeadCount()
             If arrcount > 0 Then
                 For any = 0 To arrcount - 1
-                    namelen = PutArrowHead(swDisplayData.GetArrowHeadAtIndex2(any), swAnn, viewScaleRatio)
-                    AddBlockArray(viewBlkObj, namelen)
+                    dbIndex = PutArrowHead(swDisplayData.GetArrowHeadAtIndex2(any), swAnn, viewScaleRatio)
+                    AddBlockArray(viewBlkObj, dbIndex)
                 Next any
             End If
 
@@ -355,8 +355,8 @@ Partial Module MDOutMain
                     bfullCir = Arcobj(16)
 
                     PutAnnotDbAttr(swAnn)
-                    namelen = PutArcAn(pntVal1, pntVal2, pntVal3, circRad, bfullCir, viewScaleRatio)
-                    AddBlockArray(viewBlkObj, namelen)
+                    dbIndex = PutArcAn(pntVal1, pntVal2, pntVal3, circRad, bfullCir, viewScaleRatio)
+                    AddBlockArray(viewBlkObj, dbIndex)
                     Arcobj = Nothing
                 Next any
             End If
@@ -386,8 +386,8 @@ Partial Module MDOutMain
                     ' Empty strings produce no text and add no block entry.
                     If TextString.Length > 0 Then
                         swTextFormat = swAnn.GetTextFormat(any)
-                        namelen = CreateText(swAnn, swTextFormat, TextString, X1Y1Points, TextAlign, viewScaleRatio, viewBlkObj)
-                        AddBlockArray(viewBlkObj, namelen)
+                        dbIndex = CreateText(swAnn, swTextFormat, TextString, X1Y1Points, TextAlign, viewScaleRatio, viewBlkObj)
+                        AddBlockArray(viewBlkObj, dbIndex)
                         swTextFormat = Nothing
                     End If
 
@@ -397,7 +397,7 @@ Partial Module MDOutMain
 
             ' The block's insertion point is whatever X1Y1Points last held. That is the last text
             ' position, or else the last line's start point, or all zeros when there were neither.
-            namelen = PutBlock(viewBlkObj, "HoleDim", X1Y1Points, -1)
+            dbIndex = PutBlock(viewBlkObj, "HoleDim", X1Y1Points, -1)
             ' The array is cleared only after the block has been created from it.
             viewBlkObj.RemoveAll
         End If
@@ -413,7 +413,7 @@ Partial Module MDOutMain
         pntVal1 = Nothing
         pntVal2 = Nothing
         pntVal3 = Nothing
-        Return namelen
+        Return dbIndex
     End Function
 
 End Module
