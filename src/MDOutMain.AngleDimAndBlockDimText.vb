@@ -198,7 +198,7 @@ Partial Module MDOutMain
         Dim preStr As String
         Dim postStr As String
 
-        Dim aryDimText As String
+        Dim degStr As String
 
         Dim numDimText As Long
 
@@ -266,10 +266,10 @@ Partial Module MDOutMain
         numDimText = swDispData.GetTextCount()
 
 
-        aryDimText = ""
+        degStr = ""
 
         If swDispDim.Type2 = swDimensionType_e.swAngularDimension Then
-            aryDimText = "°"
+            degStr = "°"
         End If
 
         swDim = swDispDim.GetDimension2(0)
@@ -302,7 +302,7 @@ Partial Module MDOutMain
                 ' Angular tolerances come back in radians, so the raw values are read again
                 ' instead of reusing the scaled ones, then turned into degrees, e.g. 0.01
                 ' gives about 0.573.
-                If aryDimText.Length > 0 Then
+                If degStr.Length > 0 Then
                     swDimTol.GetMaxValue2(maxVal)
                     swDimTol.GetMinValue2(minVal)
                     maxVal = maxVal * 180 / Math.PI
@@ -431,7 +431,7 @@ Partial Module MDOutMain
                         tolStr = "(" + tolStr + ")"
                     End If
 
-                    dimStr = dimStr & aryDimText & tolStr
+                    dimStr = dimStr & degStr & tolStr
                 End If
 
                 If preStr.Length > 0 Then
@@ -535,7 +535,7 @@ Partial Module MDOutMain
         preUTol = Nothing
         postUTol = Nothing
         postLTol = Nothing
-        aryDimText = Nothing
+        degStr = Nothing
         swDispData = Nothing
 
     End Sub

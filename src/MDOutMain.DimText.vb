@@ -29,7 +29,7 @@ Partial Module MDOutMain
         Dim suffixTxt As String = Nothing
         Dim textCount As Long = 0
 
-        Dim holeTxt As String = Nothing
+        Dim degTxt As String = Nothing
         Dim objAs As Object = Nothing
         Dim valOut As Double = 0 ' dimension value from SOLIDWORKS
         Dim dualValOut As Double = 0
@@ -104,11 +104,11 @@ Partial Module MDOutMain
         If swDispDim.IsLinked = True Then swDispDim.GetLinkedText()
         textCount = swDimData.GetTextCount()
         dimSplit = swDispDim.Split
-        holeTxt = ""
+        degTxt = ""
         ' chNum 2 marks an angular dimension. It is reset to 0 so GetDimension2 reads the first
-        ' dimension, and holeTxt carries the degree sign instead.
+        ' dimension, and degTxt carries the degree sign instead.
         If chNum = 2 Then 'Degree
-            holeTxt = "°"
+            degTxt = "°"
             chNum = 0
         End If
         swDim = swDispDim.GetDimension2(chNum)
@@ -174,7 +174,7 @@ Partial Module MDOutMain
                 TolMaxOut = TolMaxOut * 1000
                 TolMinOut = TolMinOut * 1000
 
-                If holeTxt.Length > 0 Then ' Degree
+                If degTxt.Length > 0 Then ' Degree
                     ' For angles the raw values are read again, which discards the millimetre
                     ' scaling above, and radians are converted to degrees, e.g. 0.01 becomes about
                     ' 0.573.
@@ -310,7 +310,7 @@ Partial Module MDOutMain
                 ' tolerance text exists.
                 If pTolTxt.Length > 0 Then
                     If swTol.ShowParenthesis = True Then pTolTxt = "(" & pTolTxt & ")"
-                    premTxt = premTxt & holeTxt & pTolTxt
+                    premTxt = premTxt & degTxt & pTolTxt
                 End If
                 ' Prefix and suffix wrap only the primary text, before the dual text is merged in.
                 If prefixTxt.Length > 0 Then
@@ -325,7 +325,7 @@ Partial Module MDOutMain
                 If isDual = True Then
                     If dualTolTxt.Length > 0 Then
                         If swTol.ShowParenthesis = True Then dualTolTxt = "(" & dualTolTxt & ")"
-                        dualTxt = dualTxt & holeTxt & dualTolTxt
+                        dualTxt = dualTxt & degTxt & dualTolTxt
                     End If
                     ' The brackets enclose the dual value and its tolerance but not the prefix or
                     ' suffix.
