@@ -13,7 +13,7 @@ Partial Module MDOutMain
         Dim swSFSymbol As SFSymbol = Nothing
         Dim swAnnot As Annotation = Nothing
         Dim swText As TextFormat = Nothing
-        Dim ire As LineCodeInfo
+        Dim sfLineCode As LineCodeInfo
         Dim lct As Long, iat As Long
         Dim lctLdr As Long, lctArw As Long
         Dim pLine As Object = Nothing, swArc As Object = Nothing, pTxtPos As Object = Nothing
@@ -23,7 +23,7 @@ Partial Module MDOutMain
         Dim lDefArc As Boolean
         Dim pLnIdx As Object
         Dim lStyle As Long
-        Dim iByEndPt As Long, iMltJogLdr As Long
+        Dim iAnnLdr As Long, iMltJogLdr As Long
         Dim iDirLay As Long
         Dim iCntTexts As Long
         Dim iRefPos As Integer
@@ -38,10 +38,10 @@ Partial Module MDOutMain
         While Not IsNothing(swSFSymbol)
             swAnnot = swSFSymbol.GetAnnotation
 
-            ire.nOriantation = swSFSymbol.Orientation
-            ire.Angle = swSFSymbol.GetAngle
-            ire.AllAround = swSFSymbol.GetSymbolAllAround
-            ire.Type = swSFSymbol.GetSymbol
+            sfLineCode.nOriantation = swSFSymbol.Orientation
+            sfLineCode.Angle = swSFSymbol.GetAngle
+            sfLineCode.AllAround = swSFSymbol.GetSymbolAllAround
+            sfLineCode.Type = swSFSymbol.GetSymbol
 
             ' A fresh index array per symbol collects the entity references of that symbol's
             ' block.
@@ -88,11 +88,11 @@ Partial Module MDOutMain
             'For Leader
             lctLdr = swSFSymbol.GetLeaderCount
 
-            iByEndPt = swAnnot.GetLeaderCount
+            iAnnLdr = swAnnot.GetLeaderCount
             iMltJogLdr = swAnnot.GetMultiJogLeaderCount
             lStyle = swAnnot.GetLeaderStyle
 
-            If lctLdr > 0 And iByEndPt > 0 Then
+            If lctLdr > 0 And iAnnLdr > 0 Then
                 For iat = 0 To lctLdr - 1
                     pLine = swSFSymbol.GetLeaderAtIndex(iat)
                 Next
@@ -171,7 +171,7 @@ Partial Module MDOutMain
         Dim lCtRegArc As Integer, iRegArc As Integer
         Dim swRegArc As Object = Nothing
         Dim swBasPt As Point3 = Nothing
-        Dim swSrcPt As Point3, swDstPt As Point3, swFinPt As Point3
+        Dim swSrcPt As Point3, swDstPt As Point3, swCntPt As Point3
         Dim dSrcAng As Double, dDstAng As Double, dDltAng As Double
         Dim dArcRad As Double
         Dim dDltPx As Double, dDltPy As Double
@@ -180,7 +180,7 @@ Partial Module MDOutMain
         Dim dNewPntsCrd() As Double
         Dim lRval As Long
         Dim lDefArc As Boolean
-        Dim lngerr As Boolean
+        Dim isCallout As Boolean
 
         swCThread = swAView.GetFirstCThread
 
@@ -201,7 +201,7 @@ Partial Module MDOutMain
                 If lCtRegArc > 0 Then
                     For iRegArc = 0 To lCtRegArc - 1
                         swRegArc = swDispData.GetArcAtIndex2(iRegArc)
-                        ' Elements 4–5 give the start, 7–8 the end and 10–11 the centre (swFinPt),
+                        ' Elements 4–5 give the start, 7–8 the end and 10–11 the centre (swCntPt),
                         ' all scaled by 1000 / viewScaleRatio.
                         swSrcPt.x = swRegArc(4) * 1000 / viewScaleRatio
                         swSrcPt.y = swRegArc(5) * 1000 / viewScaleRatio
@@ -209,10 +209,10 @@ Partial Module MDOutMain
                         swDstPt.x = swRegArc(7) * 1000 / viewScaleRatio
                         swDstPt.y = swRegArc(8) * 1000 / viewScaleRatio
 
-                        swFinPt.x = swRegArc(10) * 1000 / viewScaleRatio
-                        swFinPt.y = swRegArc(11) * 1000 / viewScaleRatio
+                        swCntPt.x = swRegArc(10) * 1000 / viewScaleRatio
+                        swCntPt.y = swRegArc(11) * 1000 / viewScaleRatio
 
-                        dArcRad = Math.Sqrt((swSrcPt.x - swFinPt.x) ^ 2 + (swSrcPt.y - swFinPt.y) ^ 2)
+                        dArcRad = Math.Sqrt((swSrcPt.x - swCntPt.x) ^ 2 + (swSrcPt.y - swCntPt.y) ^ 2)
 
                         'calc
                         If Math.Round(swRegArc(13), 8) = 0 And Math.Round(swRegArc(14), 8) = 0 Then
@@ -221,7 +221,7 @@ Partial Module MDOutMain
                             ' approximated by a spline.
                             lDefArc = swRegArc(16)
                             Call PutAnnotDbAttr(swAnnote)  'for Color & Line Name
-                            lRval = PutArcAn(swSrcPt, swDstPt, swFinPt, dArcRad, lDefArc, viewScaleRatio)
+                            lRval = PutArcAn(swSrcPt, swDstPt, swCntPt, dArcRad, lDefArc, viewScaleRatio)
                         Else
                             ' A start equal to the end at 8 decimals is a full circle: 36 points
                             ' at 10° steps from angle 0.
@@ -233,13 +233,13 @@ Partial Module MDOutMain
                                 dDltAng = 10.0 * Math.PI / 180.0 '10 degs Angle Division
                             Else
                                 'Angle Start
-                                dDltPx = swSrcPt.x - swFinPt.x
-                                dDltPy = swSrcPt.y - swFinPt.y
+                                dDltPx = swSrcPt.x - swCntPt.x
+                                dDltPy = swSrcPt.y - swCntPt.y
                                 dSrcAng = AngleCalc(dDltPx, dDltPy)
 
                                 'Angle End
-                                dDltPx = swDstPt.x - swFinPt.x
-                                dDltPy = swDstPt.y - swFinPt.y
+                                dDltPx = swDstPt.x - swCntPt.x
+                                dDltPy = swDstPt.y - swCntPt.y
                                 dDstAng = AngleCalc(dDltPx, dDltPy)
 
                                 dDltAng = 10.0 * Math.PI / 180.0 '10 degs Angle Division
@@ -285,17 +285,17 @@ Partial Module MDOutMain
                                 dDltPx = swBasPt.X * swXFormObj(0) + swBasPt.Y * swXFormObj(3)
                                 dDltPy = swBasPt.X * swXFormObj(1) + swBasPt.Y * swXFormObj(4)
 
-                                dNewPntsCrd(i * 2) = dDltPx + swFinPt.x
-                                dNewPntsCrd(i * 2 + 1) = dDltPy + swFinPt.y
+                                dNewPntsCrd(i * 2) = dDltPx + swCntPt.x
+                                dNewPntsCrd(i * 2 + 1) = dDltPy + swCntPt.y
                             Next
 
                             If iInitAng = 0 Then
                                 ' For a partial arc, the final point is the true end point rather
                                 ' than a sampled angle, so the spline ends exactly on it.
-                                dDltPx = (swDstPt.x - swFinPt.x) * swXFormObj(0) + (swDstPt.y - swFinPt.y) * swXFormObj(3)
-                                dDltPy = (swDstPt.x - swFinPt.x) * swXFormObj(1) + (swDstPt.y - swFinPt.y) * swXFormObj(4)
-                                dNewPntsCrd((lCtLine - 1) * 2) = dDltPx + swFinPt.x
-                                dNewPntsCrd((lCtLine - 1) * 2 + 1) = dDltPy + swFinPt.y
+                                dDltPx = (swDstPt.x - swCntPt.x) * swXFormObj(0) + (swDstPt.y - swCntPt.y) * swXFormObj(3)
+                                dDltPy = (swDstPt.x - swCntPt.x) * swXFormObj(1) + (swDstPt.y - swCntPt.y) * swXFormObj(4)
+                                dNewPntsCrd((lCtLine - 1) * 2) = dDltPx + swCntPt.x
+                                dNewPntsCrd((lCtLine - 1) * 2 + 1) = dDltPy + swCntPt.y
                             End If
 
                             Call PutAnnotDbAttr(swAnnote)  'for Color & Line Name
@@ -315,7 +315,7 @@ Partial Module MDOutMain
                     Next
                 End If
             End If
-            lngerr = swCThread.ThreadCallout
+            isCallout = swCThread.ThreadCallout
 
             swCThread = swCThread.GetNext()
             If IsNothing(swCThread) Then
