@@ -144,7 +144,7 @@ Partial Module MDOutMain
                 swDim = dispInfo(dim_jj) 'get the disp dim defined by the dim_jj'th index maintained for display dims
                 ' Only types 1 and 5 carry this extra long, two points and two longs before the
                 ' precision field.
-                If dimType = 1 Or dimType = 5 Then
+                If dimType = swDimAngula Or dimType = swDimOrdAngula Then
                     GetLongValue(dimInfo, dimReadAdd)
                     GetPolyPoints(dimInfo, dimReadAdd)
                     GetPolyPoints(dimInfo, dimReadAdd)
@@ -180,7 +180,7 @@ Partial Module MDOutMain
                 ldrTDir = 1 'Can define the text position of the leader line
 
                 Select Case dimType
-                    Case 0
+                    Case swDimLinear
 
                         dimPnt(0) = pnt1.x / scl
                         dimPnt(1) = pnt1.y / scl
@@ -195,7 +195,7 @@ Partial Module MDOutMain
                         PutDefDimFont(dim_ii, swDim)
                         ldrTDir = GetLeaderDir(swDim, dimPnt, baseDimTlinePnt, scl)
 
-                        If swDim.Type2 = 4 Then ' arc length
+                        If swDim.Type2 = swDimensionType_e.swArcLengthDimension Then ' arc length
                             Dim leg As SolidWorks.Interop.sldworks.MathPoint = Nothing, arr As Object, argType As Integer
 
                             ' The reference points are taken in meters and scaled by 1000 only.
@@ -317,7 +317,7 @@ Partial Module MDOutMain
                         dim_jj = dim_jj + 1 'increments display dim index ONLY when the dim is drawn
 
                         '------------------------------------------------------------------------------------------
-                    Case 1
+                    Case swDimAngula
                         Dim angPnt(3) As Double, angPnts(3) As Double, angAbsPnts(3) As Double
 
                         Dim LDL As Double
@@ -370,7 +370,7 @@ Partial Module MDOutMain
 
                         dim_jj = dim_jj + 1 'increments display dim index ONLY when the dim is drawn
                         '----------------------------------------------------------------------------------------------------
-                    Case 2
+                    Case swDimRadial
                         Dim holeCallOut As Boolean
                         Dim linDim As Boolean = swDim.DisplayAsLinear
                         holeCallOut = swDim.IsHoleCallout()
@@ -481,7 +481,7 @@ Partial Module MDOutMain
                         dim_jj = dim_jj + 1 'increments display dim index ONLY when the dim is drawn
 
                         '-------------------------------------------------------------------------------------------------
-                    Case 3
+                    Case swDimOrdinate
                         dimPnt(0) = pnt1.x / scl
                         dimPnt(1) = pnt1.y / scl
 
@@ -547,7 +547,7 @@ Partial Module MDOutMain
 
                         dim_jj = dim_jj + 1 'increments display dim index ONLY when the dim is drawn
                         '------------------------------------------------------------------------------------------------
-                    Case 4
+                    Case swDimChamfer
 
                         baseDimPnt(0) = absText.x / scl
                         baseDimPnt(1) = absText.y / scl
@@ -574,7 +574,7 @@ Partial Module MDOutMain
 
                         dim_jj = dim_jj + 1 'increments display dim index ONLY when the dim is drawn
                         '------------------------------------------------------------------------------
-                    Case 5
+                    Case swDimOrdAngula
                         Dim angPnt(3) As Double, angPnts(3) As Double, angAbsPnts(3) As Double
 
                         Dim LDL As Double
