@@ -375,7 +375,7 @@ Partial Module MDOutMain
                         Dim linDim As Boolean = swDim.DisplayAsLinear
                         holeCallOut = swDim.IsHoleCallout()
 
-                        Dim jj As Integer = 0
+                        Dim skipTxt As Integer = 0
 
                         ' When subtype 1 is shown as linear, it is rebuilt as a linear dimension
                         ' with the same jog-mode test as case 0, but no leader flip is computed.
@@ -430,10 +430,10 @@ Partial Module MDOutMain
                             If dimSubType = 1 Then
 
                                 If holeCallOut = True Then  ' Dimension is a hole callout
-                                    ' jj = 1 skips the text replacement after the Select block for
+                                    ' skipTxt = 1 skips the text replacement after the Select block for
                                     ' hole callouts.
                                     cuBlkAdd = PutHoleDiam(scl, dim_ii, swDim)
-                                    jj = 1
+                                    skipTxt = 1
                                 Else
                                     If DIM_MODE = 0 Then
                                         ' In DIM_MODE 0 the offset distance from the center is
@@ -467,7 +467,7 @@ Partial Module MDOutMain
                                 End If
                             End If
                         End If
-                        If jj = 0 Then
+                        If skipTxt = 0 Then
 
                             If (DIM_MODE = 1) Then
                                 Call ReplaceDimText(dim_ii, cuBlkAdd, 0, dimPnt3d, arrowLdir, False, dimPrec, viewSR,
