@@ -77,11 +77,11 @@ Partial Module MDOutMain
             End If
 
             clrIndex = swCmAnnot.Color
-            ' EntyCnt counts the type array and TypCnt the entity array. A mark is drawn only when
+            ' TypCnt counts the type array and EntyCnt the entity array. A mark is drawn only when
             ' both have the same length, so index iCnt pairs each type with its entity; otherwise
             ' the whole mark is skipped.
-            EntyCnt = UBound(varTypes) + 1
-            TypCnt = UBound(varEntys) + 1
+            TypCnt = UBound(varTypes) + 1
+            EntyCnt = UBound(varEntys) + 1
 
             If EntyCnt = TypCnt Then
 
@@ -246,7 +246,7 @@ Partial Module MDOutMain
     ' ========================================================
     Public Sub CreateCenterLine(swSkClin As Sketch, viewPos As Object, viewBlkObj As Object, viewSR As Double, baseSR As Double)
         Dim i As Long
-        Dim varType As Object
+        Dim varLines As Object
         Dim lineCnt As Long
         Dim iLTyp As Long
         Dim swEntAtt As Utility.EntAttr
@@ -256,34 +256,34 @@ Partial Module MDOutMain
         Dim dCir(2) As Double
         Dim iEnt As Long
 
-        varType = Nothing
+        varLines = Nothing
         ' The count and GetLines2 use the same cross-hatch filter, so the count matches the
         ' entries in the array.
         lineCnt = swSkClin.GetLineCount2(swCrossHatchFilter_e.swCrossHatchExclude)
 
         If lineCnt < 1 Then Exit Sub
 
-        varType = swSkClin.GetLines2(swCrossHatchFilter_e.swCrossHatchExclude)
+        varLines = swSkClin.GetLines2(swCrossHatchFilter_e.swCrossHatchExclude)
 
-        If IsNothing(varType) Then Exit Sub
+        If IsNothing(varLines) Then Exit Sub
 
         ' Each line takes 12 consecutive values starting at i*12. Element 2 is mapped to a line
         ' type, 6 to 7 hold the start and 9 to 10 the end, in metres. Z is not used.
         For i = 0 To lineCnt - 1
 
-            iLTyp = Libraries.GetLineTypeNum(varType(2 + (i * 12))) '図面DBのタイプ
+            iLTyp = Libraries.GetLineTypeNum(varLines(2 + (i * 12))) '図面DBのタイプ
 
             ' Only lines that map to type 4 are exported, the same type PutCenterMark uses for its
             ' arms.
             If iLTyp = 4 Then '中心線の場合
 
-                swEntAtt = Libraries.GetEntAttr(varType, i * 12) '図面DBのひな形を戻している???
+                swEntAtt = Libraries.GetEntAttr(varLines, i * 12) '図面DBのひな形を戻している???
 
-                sPnt.x = CDbl(varType(6 + (i * 12))) * 1000
-                sPnt.y = CDbl(varType(7 + (i * 12))) * 1000
+                sPnt.x = CDbl(varLines(6 + (i * 12))) * 1000
+                sPnt.y = CDbl(varLines(7 + (i * 12))) * 1000
 
-                ePnt.x = CDbl(varType(9 + (i * 12))) * 1000
-                ePnt.y = CDbl(varType(10 + (i * 12))) * 1000
+                ePnt.x = CDbl(varLines(9 + (i * 12))) * 1000
+                ePnt.y = CDbl(varLines(10 + (i * 12))) * 1000
 
                 Call Libraries.PutDbAttr(swEntAtt)
                 ' The view/base ratio is passed as a single scale; viewPos is handed over
@@ -300,7 +300,7 @@ Partial Module MDOutMain
             End If
 
         Next
-        varType = Nothing
+        varLines = Nothing
     End Sub
 
     Public Sub PutCenterLine(swAView As SolidWorks.Interop.sldworks.View, viewPos As Object, viewBlkObj As Object, viewSR As Double, baseSR As Double)
