@@ -12,9 +12,8 @@ Partial Module MDOutMain
     Public Sub PutGtol(ByVal swAView As SolidWorks.Interop.sldworks.View, ByVal viewPos As Object, ByVal viewBlkObj As Object, ByVal viewScaleRatio As Double)
 
         Dim swAGtol As SolidWorks.Interop.sldworks.Gtol = Nothing
-        Dim swFrames As Object = Nothing
         Dim swFrame As SolidWorks.Interop.sldworks.Frame
-        Dim annList As SolidWorks.Interop.sldworks.Annotation = Nothing
+        Dim swAnnot As SolidWorks.Interop.sldworks.Annotation = Nothing
         Dim myTextFormat As SolidWorks.Interop.sldworks.TextFormat = Nothing
 
         Dim leaderCount As Long
@@ -64,7 +63,7 @@ Partial Module MDOutMain
         If IsNothing(swAGtol) Then Exit Sub
 
         Do While Not IsNothing(swAGtol)
-            swFrames = swAGtol.GetAllAround()
+            hasAllaround = swAGtol.GetAllAround()
 
             hasLeader = 0
             leadCnt = 0
@@ -83,7 +82,7 @@ Partial Module MDOutMain
                 attachPos = swAGtol.GetAttachPos()
             End If
 
-            hasAllaround = swAGtol.GetLeaderSide()
+            leaderSide = swAGtol.GetLeaderSide()
             leaderCount = swAGtol.GetLeaderCount()
             leaderInfo = swAGtol.GetLeaderInfo()
 
@@ -103,12 +102,12 @@ Partial Module MDOutMain
             arrowHeadInfo = swAGtol.GetArrowHeadInfo()
 
             frameCount = swAGtol.GetFrameCount()
-            Dim greolSymbol As Object
-            Dim greolDiameterCheck As Object
+            Dim frameSymbols As Object
+            Dim frameDiaSymbols As Object
             For i = 1 To frameCount
-                greolSymbol = swAGtol.GetFrameSymbols2(i)
-                greolDiameterCheck = swAGtol.GetFrameDiameterSymbols(i)
-                If (IsNothing(greolSymbol)) Then
+                frameSymbols = swAGtol.GetFrameSymbols2(i)
+                frameDiaSymbols = swAGtol.GetFrameDiameterSymbols(i)
+                If (IsNothing(frameSymbols)) Then
                 End If
             Next
 
@@ -135,9 +134,9 @@ Partial Module MDOutMain
 
             Dim ffPoints As Object = swAGtol.GetTextPoint()
 
-            annList = swAGtol.GetAnnotation
+            swAnnot = swAGtol.GetAnnotation
             ' The format at index 0 is used for every text of this frame.
-            myTextFormat = annList.GetTextFormat(0)
+            myTextFormat = swAnnot.GetTextFormat(0)
 
             For i = 0 To cffTextCount - 1
                 swGtolText = swAGtol.GetTextAtIndex(i)
@@ -156,7 +155,7 @@ Partial Module MDOutMain
                 ' Empty strings make no text entity and add no index to the block.
                 If swGtolText.Length > 0 Then
 
-                    textCreate = CreateText(annList, myTextFormat, CStr(swGtolText), linePt1, jt, viewScaleRatio, startBlock)
+                    textCreate = CreateText(swAnnot, myTextFormat, CStr(swGtolText), linePt1, jt, viewScaleRatio, startBlock)
                     AddBlockArray(startBlock, textCreate)
                 End If
             Next
@@ -164,12 +163,12 @@ Partial Module MDOutMain
             myTextFormat = Nothing
 
             Dim geoLeaderNum As Long
-            geoLeaderNum = annList.GetLeaderCount()
-            leaderStyle = annList.GetLeaderStyle()
+            geoLeaderNum = swAnnot.GetLeaderCount()
+            leaderStyle = swAnnot.GetLeaderStyle()
 
             If geoLeaderNum > 0 Then
                 For i = 0 To geoLeaderNum - 1
-                    textCreate = PutAnnoLeader(swAGtol.GetLeaderAtIndex2(i), leaderStyle, annList, viewScaleRatio)
+                    textCreate = PutAnnoLeader(swAGtol.GetLeaderAtIndex2(i), leaderStyle, swAnnot, viewScaleRatio)
                     AddBlockArray(startBlock, textCreate)
                 Next
             End If
@@ -192,7 +191,7 @@ Partial Module MDOutMain
                 arcDirection = cffArcArray(10)
                 ' Called right before each arc or line is put, the same way in the line and datum
                 ' loops. Keep it ahead of the put call.
-                PutAnnotDbAttr(annList)
+                PutAnnotDbAttr(swAnnot)
                 textCreate = PutArcAn(arcPt1, arcPt2, arcPt3, leaderRadius, arcDirection, viewScaleRatio)
                 AddBlockArray(startBlock, textCreate)
             Next
@@ -207,7 +206,7 @@ Partial Module MDOutMain
                 linePt1(1) = (swLinePosition(2) * 1000 / viewScaleRatio)
                 linePt2(0) = (swLinePosition(4) * 1000 / viewScaleRatio)
                 linePt2(1) = (swLinePosition(5) * 1000 / viewScaleRatio)
-                PutAnnotDbAttr(annList)
+                PutAnnotDbAttr(swAnnot)
                 textCreate = PutLineAn(linePt1(0), linePt1(1), linePt2(0), linePt2(1), viewScaleRatio)
                 AddBlockArray(startBlock, textCreate)
             Next
@@ -247,14 +246,13 @@ Partial Module MDOutMain
 
         Loop
         myGtolArray = Nothing
-        swFrames = Nothing
         arrowHeadInfo = Nothing
         leaderInfo = Nothing
         swTextPosition = Nothing
         cffArcArray = Nothing
         swLinePosition = Nothing
         myTextFormat = Nothing
-        annList = Nothing
+        swAnnot = Nothing
         swAGtol = Nothing
     End Sub
 
@@ -281,7 +279,7 @@ Partial Module MDOutMain
         Dim arrowAr As Long
         Dim textNum As Long
 
-        Dim leaderArr As Object = Nothing
+        Dim arcPosArr As Object = Nothing
         Dim linePosArr As Object = Nothing
         Dim trianglePosArr As Object = Nothing
         Dim arrowPos As Object = Nothing
@@ -348,19 +346,19 @@ Partial Module MDOutMain
 
             For i = 0 To datumArcCount - 1
 
-                leaderArr = swDatumTag.GetArcAtIndex(i)
+                arcPosArr = swDatumTag.GetArcAtIndex(i)
 
                 ' Arc layout matches the Gtol arcs: points at 1-2, 4-5 and 7-8, and the direction
                 ' at 10.
-                datumArcPt1.x = CDbl(leaderArr(1)) * 1000 / viewScaleRatio
-                datumArcPt1.y = CDbl(leaderArr(2)) * 1000 / viewScaleRatio
-                datumArcPt2.x = CDbl(leaderArr(4)) * 1000 / viewScaleRatio
-                datumArcPt2.y = CDbl(leaderArr(5)) * 1000 / viewScaleRatio
-                datumArcPt3.x = CDbl(leaderArr(7)) * 1000 / viewScaleRatio
-                datumArcPt3.y = CDbl(leaderArr(8)) * 1000 / viewScaleRatio
+                datumArcPt1.x = CDbl(arcPosArr(1)) * 1000 / viewScaleRatio
+                datumArcPt1.y = CDbl(arcPosArr(2)) * 1000 / viewScaleRatio
+                datumArcPt2.x = CDbl(arcPosArr(4)) * 1000 / viewScaleRatio
+                datumArcPt2.y = CDbl(arcPosArr(5)) * 1000 / viewScaleRatio
+                datumArcPt3.x = CDbl(arcPosArr(7)) * 1000 / viewScaleRatio
+                datumArcPt3.y = CDbl(arcPosArr(8)) * 1000 / viewScaleRatio
 
                 datumArcRadius = Math.Sqrt(((datumArcPt1.x - datumArcPt3.x) ^ 2) + ((datumArcPt1.y - datumArcPt3.y) ^ 2))
-                datumArcDirection = leaderArr(10)
+                datumArcDirection = arcPosArr(10)
                 PutAnnotDbAttr(swAnnotation)
                 datumAr = PutArcAn(datumArcPt1, datumArcPt2, datumArcPt3, datumArcRadius, datumArcDirection, viewScaleRatio)
                 AddBlockArray(startBlock, datumAr)
@@ -470,7 +468,7 @@ Partial Module MDOutMain
             End If
         Loop
 
-        leaderArr = Nothing
+        arcPosArr = Nothing
         linePosArr = Nothing
         trianglePosArr = Nothing
         arrowPos = Nothing
