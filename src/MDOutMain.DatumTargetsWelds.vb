@@ -13,7 +13,7 @@ Partial Module MDOutMain
         Dim swTextFormat As TextFormat = Nothing
 
         Dim textVal As String
-        Dim textJust As Long
+        Dim textRef As Long
         Dim TargetShape As Long
         Dim TextCount As Long
         Dim ArrowHeadCount As Long
@@ -120,11 +120,11 @@ Partial Module MDOutMain
                     swTextFormat = CType(swAnot.GetTextFormat(0), TextFormat)
                     For i = 0 To TextCount - 1
                         textVal = swADTRsym.GetTextAtIndex(i)
-                        textJust = swADTRsym.GetTextRefPositionAtIndex(i)
+                        textRef = swADTRsym.GetTextRefPositionAtIndex(i)
                         swTextPosition = swADTRsym.GetTextPositionAtIndex(i)
                         P1(0) = swTextPosition(0) * 1000 / viewScaleRatio
                         P1(1) = swTextPosition(1) * 1000 / viewScaleRatio
-                        justi = GetTextJust(textJust)
+                        justi = GetTextJust(textRef)
                         ' Empty strings create no text entity and add nothing to the block.
                         If textVal.Length > 0 Then
                             ret = CreateText(swAnot, swTextFormat, textVal, P1, justi, viewScaleRatio, blkObj)
@@ -274,7 +274,7 @@ Partial Module MDOutMain
         Dim P1(2) As Double
         Dim P2(2) As Double
 
-        Dim TrianglCount As Long
+        Dim TriangleCount As Long
         Dim ArrowHeadCount As Long
 
         Dim symmetric As Boolean
@@ -326,12 +326,12 @@ Partial Module MDOutMain
 
             Next
 
-            TrianglCount = swWeldSymbol.GetTriangleCount
+            TriangleCount = swWeldSymbol.GetTriangleCount
             ' Triangles are drawn only under the same FieldWeld condition as the third line.
             If FieldWeld <> 1 Then
                 Call PutAnnotDbAttr(swAnot)
 
-                For i = 0 To TrianglCount - 1
+                For i = 0 To TriangleCount - 1
                     swTriangle = swWeldSymbol.GetTriangleAtIndex(i)
                     P0(0) = swTriangle(0) * 1000 / viewScaleRatio
                     P0(1) = swTriangle(1) * 1000 / viewScaleRatio
@@ -392,9 +392,9 @@ Partial Module MDOutMain
                 Next
             End If
             ref = swAnot.GetLeaderStyle
-            Dim k As Long
-            k = swAnot.GetLeaderCount
-            If (LeaderCount > 0) And (k > 0) And (MultiJogLeaderCount = 0) Then
+            Dim AnnLeaderCount As Long
+            AnnLeaderCount = swAnot.GetLeaderCount
+            If (LeaderCount > 0) And (AnnLeaderCount > 0) And (MultiJogLeaderCount = 0) Then
 
                 For i = 0 To LeaderCount - 1
                     Dim swLeader As Object = swWeldSymbol.GetLeaderAtIndex(i)
