@@ -117,7 +117,7 @@ Partial Module MDOutMain
                 'Text
                 If TextCount > 0 Then
                     ' The format of the first text is applied to every text of the symbol.
-                    swTextFormat = CType(swAnot.GetTextFormat(0), TextFormat)
+                    swTextFormat = swAnot.GetTextFormat(0)
                     For i = 0 To TextCount - 1
                         textVal = swADTRsym.GetTextAtIndex(i)
                         textRef = swADTRsym.GetTextRefPositionAtIndex(i)
@@ -432,7 +432,7 @@ Partial Module MDOutMain
             Dim justi As Integer
             If TextCount > 0 Then
                 ' The format of the first text is used for all texts of the weld symbol.
-                swTextFormat = CType(swAnot.GetTextFormat(0), TextFormat)
+                swTextFormat = swAnot.GetTextFormat(0)
                 For i = 0 To TextCount - 1
                     textVal = swWeldSymbol.GetTextAtIndex(i)
                     textRef = swWeldSymbol.GetTextRefPositionAtIndex(i)

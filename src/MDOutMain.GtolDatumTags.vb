@@ -155,7 +155,7 @@ Partial Module MDOutMain
                 ' Empty strings make no text entity and add no index to the block.
                 If swGtolText.Length > 0 Then
 
-                    textCreate = CreateText(swAnnot, myTextFormat, CStr(swGtolText), linePt1, jt, viewScaleRatio, startBlock)
+                    textCreate = CreateText(swAnnot, myTextFormat, swGtolText, linePt1, jt, viewScaleRatio, startBlock)
                     AddBlockArray(startBlock, textCreate)
                 End If
             Next
@@ -431,7 +431,7 @@ Partial Module MDOutMain
 
                 For i = 0 To textCount - 1
                     textHeight = (swDatumTag.GetTextHeightAtIndex(i)) * 1000 / viewScaleRatio
-                    inv = CBool(swDatumTag.GetTextInvertAtIndex(i))
+                    inv = swDatumTag.GetTextInvertAtIndex(i)
                     bottomAngle = swDatumTag.GetTextAngleAtIndex(i)
                     refAttachPosition = swDatumTag.GetTextRefPositionAtIndex(i)
                     textString = swDatumTag.GetTextAtIndex(i)
