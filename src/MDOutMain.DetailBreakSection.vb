@@ -17,7 +17,7 @@ Partial Module MDOutMain
         Dim swText As TextFormat
         Dim detailCircleCount As Integer
         Dim numStyles As Integer
-        Dim vDetailCirles As Object = Nothing
+        Dim vDetailCircles As Object = Nothing
         'Create a default Db attr for the drawing view display object which has general properties.
         Dim defaultDbAttr As EntAttr
         Dim dcStyle As Long
@@ -36,8 +36,8 @@ Partial Module MDOutMain
 
         'For each detail circle
         If detailCircleCount >= 1 Then
-            vDetailCirles = swAView.GetDetailCircles()
-            If (IsNothing(vDetailCirles) = True) Then Exit Sub
+            vDetailCircles = swAView.GetDetailCircles()
+            If (IsNothing(vDetailCircles) = True) Then Exit Sub
 
             'Set the defaultDbAttr
             defaultDbAttr.color = 0
@@ -49,7 +49,7 @@ Partial Module MDOutMain
 
             For i As Integer = 0 To (detailCircleCount - 1)
 
-                swDetCir = vDetailCirles(i)
+                swDetCir = vDetailCircles(i)
                 dcStyle = swDetCir.GetStyle()       '  swDetCircleStyle_e
                 dcDisplay = swDetCir.GetDisplay()
                 profileItemsCount = swDetCir.GetProfileItemsCount()
@@ -115,7 +115,7 @@ Partial Module MDOutMain
                 swText = Nothing
             Next
             swDetCir = Nothing
-            vDetailCirles = Nothing
+            vDetailCircles = Nothing
 
             EntArray = Nothing
         End If 'detailCircleCount
@@ -257,7 +257,7 @@ Partial Module MDOutMain
     ''' </summary>
     Public Sub PutSectionLine(ByVal viewPos As Object, ByVal viewSR As Double, ByVal baseSR As Double)
         Dim swText As TextFormat = Nothing
-        Dim objFunc As DrSection
+        Dim swSection As DrSection
         Dim oDoView As SolidWorks.Interop.sldworks.View
         Dim SecInfo As Object = Nothing
         Dim arrowInfo As Object = Nothing
@@ -276,17 +276,17 @@ Partial Module MDOutMain
         Dim bloArray As Object = Nothing, blockIndex As Long
         Dim arrowArray As Object = Nothing
 
-        objFunc = GetSectionObj()
-        If IsNothing(objFunc) = True Then Exit Sub
+        swSection = GetSectionObj()
+        If IsNothing(swSection) = True Then Exit Sub
         'o---------------------------------------------------o
         'o            Get the Section view information      o
         'o---------------------------------------------------o
-        oDoView = objFunc.GetView()
+        oDoView = swSection.GetView()
 
         '------ Begin working in this view ------
         If oDoView.GetVisible() = False Then
             oDoView = Nothing
-            objFunc = Nothing
+            swSection = Nothing
             Exit Sub
         End If
 
@@ -307,14 +307,14 @@ Partial Module MDOutMain
             lsTyp = swLineStyles_e.swLineCONTINUOUS
         End If
 
-        SecInfo = objFunc.GetLineInfo() ' obtains information about a section line.
-        lnTxt = objFunc.GetTextInfo() ' obtains information about the section view label.
-        arrowInfo = objFunc.GetArrowInfo() ' obtains information about the section arrows.
+        SecInfo = swSection.GetLineInfo() ' obtains information about a section line.
+        lnTxt = swSection.GetTextInfo() ' obtains information about the section view label.
+        arrowInfo = swSection.GetArrowInfo() ' obtains information about the section arrows.
 
         If (IsNothing(SecInfo)) Then
 
             oDoView = Nothing
-            objFunc = Nothing
+            swSection = Nothing
             Exit Sub
         End If
         'Get Bidimension from line points
@@ -406,8 +406,8 @@ Partial Module MDOutMain
             'Get the label text details
             If IsNothing(lnTxt) = False Then
 
-                swText = objFunc.GetTextFormat()
-                SectionViewString = objFunc.GetLabel
+                swText = swSection.GetTextFormat()
+                SectionViewString = swSection.GetLabel
 
                 'SolidWorks gives the text position in meters with base 0 at lower left of sheet, so mult by 1000 for mm
                 textInfo(0) = CDbl(lnTxt(0)) * 1000 / baseSR
@@ -434,7 +434,7 @@ Partial Module MDOutMain
         End If
 
         oDoView = Nothing
-        objFunc = Nothing
+        swSection = Nothing
     End Sub
 #End Region
 
