@@ -82,7 +82,7 @@ Partial Module MDOutMain
                             Call PutArcAn(spoint, epoint, midPoint, radius, clockWise, viewScaleRatio)
                         ElseIf dcDisplay = 0 Then
                             Select Case swSketSeg.GetType()
-                                Case 0  'swSketchLINE
+                                Case swSketchSegments_e.swSketchLINE
                                     Dim sl As SolidWorks.Interop.sldworks.SketchLine
                                     sl = CType(swSketSeg, SketchLine)
                                     startPoint = sl.GetStartPoint2()

@@ -253,7 +253,7 @@ SkipFor:
                     Case 1 'Unknown
                     Case 4 'Reference geometry
                     Case 10 'Hole callout
-                    Case 2    'linear
+                    Case MD3DIMTYPE.MD3_LINEARDIM    'linear
                         swMathPt = DimPosn(0)       'start posn 
                         ' SolidWorks API coordinates are in metres; multiplying by 1000 gives
                         ' millimetres, so 0.025 becomes 25.
@@ -291,7 +291,7 @@ SkipFor:
                         ReplaceDText(swDispDim, ph, dbld, dimPrec, BlockBase, BlockBase)         'viewscratio
                         AddBlockArray(blkObj, ph)
 
-                    Case 3     'angular
+                    Case MD3DIMTYPE.MD3_ANGLEDIM     'angular
                         ' For angular dimensions, reference point 1 is read as the vertex and
                         ' points 0 and 2 as the two ends. putDimnAngl takes them as end 2, vertex,
                         ' end 1, then text.
@@ -325,7 +325,7 @@ SkipFor:
                         ReplaceDText(swDispDim, ph, dbld, dimPrec, BlockBase, BlockBase)         'viewscratio
                         AddBlockArray(blkObj, ph)
 
-                    Case 5    'radial
+                    Case MD3DIMTYPE.MD3_RADDIM    'radial
                         swMathPt = DimPosn(0)       'start posn 
                         dblp(0) = CDbl(swMathPt.ArrayData(0)) * 1000
                         dblp(1) = CDbl(swMathPt.ArrayData(1)) * 1000
