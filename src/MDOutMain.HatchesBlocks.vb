@@ -179,7 +179,7 @@ Partial Module MDOutMain
             If IsNothing(vSKHatches) = False Then
                 ' The loop runs from 0 to UBound, so it covers every element of the returned
                 ' array.
-                For i As Long = 0 To UBound(vSKHatches) + 1 - 1
+                For i As Long = 0 To UBound(vSKHatches)
                     swSkHatch = vSKHatches(i)
                     ' GetHatchType returning -1 sends pattern 0 to MakeHatches instead.
                     Dim hType As Long = GetHatchType(swSkHatch.Pattern)
@@ -217,7 +217,7 @@ Partial Module MDOutMain
         If GetFaceHatchCnt() > 0 Then
             vFaceHatches = GetFaceHatchObj()
             If IsNothing(vFaceHatches) = False Then
-                For i As Long = 0 To UBound(vFaceHatches) + 1 - 1
+                For i As Long = 0 To UBound(vFaceHatches)
                     swFaceHatch = vFaceHatches(i)
                     Dim hType As Long = GetHatchType(swFaceHatch.Pattern)
                     Dim hFlag As Boolean = swFaceHatch.SolidFill
