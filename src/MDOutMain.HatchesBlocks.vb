@@ -259,7 +259,7 @@ Partial Module MDOutMain
         Dim swSketch As SolidWorks.Interop.sldworks.Sketch = Nothing
         Dim swBlkInst As SolidWorks.Interop.sldworks.SketchBlockInstance = Nothing
         Dim swBlkDef As SolidWorks.Interop.sldworks.SketchBlockDefinition = Nothing
-        Dim blkInstArray As Long = 0
+        Dim blkInstCnt As Long = 0
         Dim blkDefArray As Long = 0
         Dim vBlkInsts As Object = Nothing
         Dim vBlkEnts As Object = Nothing
@@ -268,13 +268,13 @@ Partial Module MDOutMain
 
         swSketch = GetSketchObj()
         If IsNothing(swSketch) = False Then
-            blkInstArray = swSketch.GetSketchBlockInstanceCount
-            If blkInstArray > 0 Then
+            blkInstCnt = swSketch.GetSketchBlockInstanceCount
+            If blkInstCnt > 0 Then
                 vBlkInsts = swSketch.GetSketchBlockInstances
                 If IsNothing(vBlkInsts) = False Then
                     ' The loop count comes from GetSketchBlockInstanceCount, so the returned array
                     ' must hold at least that many instances.
-                    For b As Long = 0 To (blkInstArray - 1)
+                    For b As Long = 0 To (blkInstCnt - 1)
                         swBlkInst = vBlkInsts(b)
                         swBlkDef = swBlkInst.Definition
                         vBlkEnts = pDBObj.NewIndexArray
