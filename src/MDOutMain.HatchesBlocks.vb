@@ -44,9 +44,8 @@ Partial Module MDOutMain
                     rc = pDBObj.putFill(0, hType, dHatchPt, vEntArr)
                 End If
             Else
-                Dim rc As Long
                 ' Solid fill takes only the boundary group, so the seed point is not used here.
-                rc = pDBObj.putPaint(vEntArr)
+                pDBObj.putPaint(vEntArr)
             End If
             ' The boundary group is cleared and released whether the fill worked or not.
             vEntArr.RemoveAll()
@@ -294,25 +293,22 @@ Partial Module MDOutMain
                             If swBlkDef.GetEllipseCount > 0 Then
                                 Call CreateBlkEllipses(swBlkDef, dPoint, viewScaleRatio, vBlkEnts)
                             End If
-                            Dim noteCnt As Long = swBlkDef.GetNoteCount
+                            swBlkDef.GetNoteCount()
                             Dim dimCnt As Long = swBlkDef.GetDisplayDimensionCount
                             If dimCnt > 0 Then
                                 Call PutBlkDimensions(swBlkDef, dPoint, viewScaleRatio, viewScaleRatio, vBlkEnts)
                             End If
                             Dim numOfSpline As Integer
                             Dim pnlTop As Long
-                            Dim parabolaCnt As Long
-                            Dim instCnt As Long
-                            Dim uPointCnt As Long
                             numOfSpline = swBlkDef.GetSplineCount(pnlTop)
                             If numOfSpline > 0 Then
                                 Call CreateBlkSplines(swBlkDef, dPoint, viewScaleRatio, vBlkEnts)
                             End If
                             numOfSpline = swBlkDef.GetSplineInterpolateCount(pnlTop)
                             numOfSpline = swBlkDef.GetSplineParamsCount(pnlTop)
-                            parabolaCnt = swBlkDef.GetParabolaCount()
-                            instCnt = swBlkDef.GetInstanceCount()
-                            uPointCnt = swBlkDef.GetUserPointsCount()
+                            swBlkDef.GetParabolaCount()
+                            swBlkDef.GetInstanceCount()
+                            swBlkDef.GetUserPointsCount()
                         End If
                         ' A block is written even when the definition is Nothing, in which case
                         ' the index array is empty.

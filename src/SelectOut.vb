@@ -150,7 +150,6 @@ Sub PutSketchEntity(ByVal skObj As SolidWorks.Interop.sldworks.SketchSegment, By
             ' The code assumes at least one point. With zero points, the closure test further down
             ' would index pointArray(-2).
             Dim pointCount As Long = skSpline.GetPointCount
-            Dim result As Long
 
             splinePoints = skSpline.GetPoints2
             ' A VB ReDim bound is the upper index, so this allocates pointCount*2+1 slots. Only
@@ -179,10 +178,10 @@ Sub PutSketchEntity(ByVal skObj As SolidWorks.Interop.sldworks.SketchSegment, By
             If Math.Round(pointArray(0), 8) = Math.Round(pointArray(pointCount * 2 - 2), 8) And Math.Round(pointArray(1), 8) = Math.Round(pointArray(pointCount * 2 - 1), 8) Then
                 ' Closed spline: pointCount-1 distinct points with flag 1. For example, 5 points
                 ' where the last equals the first are sent as 4 points.
-                result = pDBObj.putSpln(pointCount - 1, openArray, 1)
+                pDBObj.putSpln(pointCount - 1, openArray, 1)
             Else
                 ' Open spline: all pointCount points with flag 0.
-                result = pDBObj.putSpln(pointCount, pointArray, 0)
+                pDBObj.putSpln(pointCount, pointArray, 0)
             End If
 
             pointArray = Nothing
