@@ -280,13 +280,13 @@ Partial Module MDOutMain
                                 ' record is written as a true arc from its centre and start point.
                                 If Math.Round(dbl4.x, 8) = 0 And Math.Round(dbl4.y, 8) = 0 Then
                                     Dim wRadius As Double
-                                    Dim bisTure As Double
+                                    Dim rotDir As Double
                                     Dim uv As Boolean
                                     ' 2D distance from centre to start. For example, centre (0,0)
                                     ' and start (3,4) give radius 5.
                                     wRadius = Math.Sqrt((sPnt.x - mPnt.x) ^ 2 + (sPnt.y - mPnt.y) ^ 2)
-                                    bisTure = GetClockWise(mPnt, edObj, arrayCount)
-                                    uv = IIf(bisTure < 0, False, True)
+                                    rotDir = GetClockWise(mPnt, edObj, arrayCount)
+                                    uv = IIf(rotDir < 0, False, True)
                                     retBlkenum = PutArcSC(sPnt, ePnt, mPnt, wRadius, uv, vecXform, myScale)
                                     arrayCount = arrayCount + (lType * 3)
                                 Else
@@ -299,10 +299,10 @@ Partial Module MDOutMain
                                         If retLong = -1 Then
                                             radius = GetArcData(edObj, arrayCount, lType, mPnt, sPnt, ePnt)
                                             If radius > 0 Then
-                                                Dim bisTure As Double
+                                                Dim rotDir As Double
                                                 Dim uv As Boolean
-                                                bisTure = GetClockWise(mPnt, edObj, arrayCount)
-                                                uv = IIf(bisTure < 0, False, True)
+                                                rotDir = GetClockWise(mPnt, edObj, arrayCount)
+                                                uv = IIf(rotDir < 0, False, True)
                                                 retBlkenum = PutArcSC(sPnt, ePnt, mPnt, radius, uv, vecXform, myScale)
                                                 arrayCount = arrayCount + (lType * 3)
                                             Else
@@ -325,7 +325,7 @@ Partial Module MDOutMain
                                 Dim minorRad As Double
                                 Dim dbl3 As Point3
                                 Dim dbl4 As Point3
-                                Dim bisTure As Double
+                                Dim rotDir As Double
                                 Dim uv As Boolean
                                 Dim polyAttr As PolyEntAttr
 
@@ -355,12 +355,12 @@ Partial Module MDOutMain
                                 dblCenter(0) = ePnt.x
                                 dblCenter(1) = ePnt.y
 
-                                bisTure = GetClockWise(mPnt, edObj, arrayCount)
+                                rotDir = GetClockWise(mPnt, edObj, arrayCount)
                                 ' Angles are in degrees from the two direction vectors. For
                                 ' example, dbl3 = (0, 1000) gives 90.
                                 startAngle = Math.Atan2(dbl3.y, dbl3.x) * 180 / Math.PI
                                 endAngle = Math.Atan2(dbl4.y, dbl4.x) * 180 / Math.PI
-                                uv = IIf(bisTure < 0, False, True)
+                                uv = IIf(rotDir < 0, False, True)
                                 ' And binds tighter than Or, so this reads as two groups. One
                                 ' group has dbl3 on the Y axis and dbl4 on the X axis, each at
                                 ' length 1000. The other group has them the other way round. Only
@@ -369,9 +369,9 @@ Partial Module MDOutMain
                                 If Math.Round(dbl3.x, 8) = 0 And Math.Round(Math.Abs(dbl3.y), 8) = 1000 And Math.Round(Math.Abs(dbl4.x), 8) = 1000 And Math.Round(dbl4.y, 8) = 0 Or Math.Round(Math.Abs(dbl3.x), 8) = 1000 And Math.Round(dbl3.y, 8) = 0 And Math.Round(dbl4.x, 8) = 0 And Math.Round(Math.Abs(dbl4.y), 8) = 1000 Then
                                     ' A direction of exactly 0 would otherwise map to True. With
                                     ' an end angle of 90, it is forced to the False direction.
-                                    If Math.Round(bisTure, 8) = 0 And Math.Round(endAngle, 8) = 90 Then
-                                        bisTure = -1
-                                        uv = IIf(bisTure < 0, False, True)
+                                    If Math.Round(rotDir, 8) = 0 And Math.Round(endAngle, 8) = 90 Then
+                                        rotDir = -1
+                                        uv = IIf(rotDir < 0, False, True)
                                     End If
                                     retBlkenum = PutEllipsesSC(sPnt, ePnt, mPnt, radius, minorRad, startAngle, uv, vecXform, myScale)
                                     arrayCount = arrayCount + (lType * 3)
@@ -463,7 +463,7 @@ Partial Module MDOutMain
                 edObj = Nothing
             ElseIf modelType = swDocumentTypes_e.swDocASSEMBLY Then
                 Dim swComp As Component2 = Nothing
-                Dim swBody As Object = Nothing
+                Dim vComps As Object = Nothing
                 Dim edges As Object = Nothing
                 Dim cCount As Long
                 Dim cIdx As Long
@@ -471,10 +471,10 @@ Partial Module MDOutMain
                 Dim vCount As Long
 
                 cCount = swLView.GetVisibleComponentCount()
-                swBody = swLView.GetVisibleComponents()
+                vComps = swLView.GetVisibleComponents()
 
                 For cIdx = 0 To cCount - 1
-                    swComp = swBody(cIdx)
+                    swComp = vComps(cIdx)
                     retStr = swComp.Name2
                     vCount = swLView.GetVisibleEntityCount2(swComp, swViewEntityType_e.swViewEntityType_Edge)
                     edges = swLView.GetVisibleEntities2(swComp, swViewEntityType_e.swViewEntityType_Edge)
@@ -491,7 +491,7 @@ Partial Module MDOutMain
                     edges = Nothing
                     swComp = Nothing
                 Next cIdx
-                swBody = Nothing
+                vComps = Nothing
             End If
 
             swLView.SetDisplayMode3(uId, dispMode, hlrDis, shadeEdgeFlag)
