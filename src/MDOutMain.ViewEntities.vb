@@ -118,7 +118,7 @@ Partial Module MDOutMain
         Dim selfdModel As ModelDoc2 = Nothing
         Dim childModel As ModelDoc2 = Nothing
         Dim selData As SelectData = Nothing
-        Dim chidComp As DrawingComponent = Nothing
+        Dim childComp As DrawingComponent = Nothing
         Dim drawComp As Component2 = Nothing
         Dim vsubDComps As Object = Nothing
         Dim vDComp As Object = Nothing
@@ -133,9 +133,9 @@ Partial Module MDOutMain
             ' The loop runs to GetChildrenCount, so the children array must hold at least that
             ' many entries.
             For indx As Long = 0 To cntDComp - 1
-                chidComp = swSubDComps(indx)
-                If (Not IsNothing(chidComp)) Then
-                    drawComp = chidComp.Component
+                childComp = swSubDComps(indx)
+                If (Not IsNothing(childComp)) Then
+                    drawComp = childComp.Component
 
                     If Not IsNothing(drawComp) Then
                         childModel = drawComp.GetModelDoc2()
@@ -168,13 +168,13 @@ Partial Module MDOutMain
                             End If
 
                             If (childModel.GetType() = swDocumentTypes_e.swDocASSEMBLY) Then
-                                SubDrawingComponent(chidComp, viewCount, hiddenArray, mode, defView)
+                                SubDrawingComponent(childComp, viewCount, hiddenArray, mode, defView)
                             End If
                             childModel = Nothing
                         End If
                         drawComp = Nothing
                     End If
-                    chidComp = Nothing
+                    childComp = Nothing
                 End If
             Next
         End If
@@ -191,7 +191,7 @@ Partial Module MDOutMain
         ' by recursion, as in PutTreeCtlItem.
         Dim selfdModel As ModelDoc2 = Nothing
         Dim childModel As ModelDoc2 = Nothing
-        Dim chidComp As DrawingComponent = Nothing
+        Dim childComp As DrawingComponent = Nothing
         Dim drawComp As Component2 = Nothing
         Dim vsubDComps As Object = Nothing
         Dim vDComp As Object = Nothing
@@ -203,9 +203,9 @@ Partial Module MDOutMain
         cntDComp = swDrawComp.GetChildrenCount()
         If (Not (IsNothing(swSubDComps))) Then
             For indx As Long = 0 To cntDComp - 1
-                chidComp = swSubDComps(indx)
-                If (Not IsNothing(chidComp)) Then
-                    drawComp = chidComp.Component
+                childComp = swSubDComps(indx)
+                If (Not IsNothing(childComp)) Then
+                    drawComp = childComp.Component
                     If IsNothing(drawComp) Then childModel = Nothing Else childModel = drawComp.GetModelDoc2()
                     If Not IsNothing(childModel) Then
                         If (childModel.GetType() = swDocumentTypes_e.swDocPART) Then
@@ -222,10 +222,10 @@ Partial Module MDOutMain
                             selfdModel.ClearSelection2(True)
                         End If
                         If (childModel.GetType() = swDocumentTypes_e.swDocASSEMBLY) Then
-                            PutSubDrawItem(chidComp, addMode, gupMode, cupMode, baseScaleRatio, mp, swLView, pDocObj)
+                            PutSubDrawItem(childComp, addMode, gupMode, cupMode, baseScaleRatio, mp, swLView, pDocObj)
                         End If
                     End If
-                    chidComp = Nothing
+                    childComp = Nothing
                 End If
             Next
         End If
