@@ -215,8 +215,8 @@ Sub GetSelectEntities()
     Dim skView As SolidWorks.Interop.sldworks.View = Nothing, skNView As SolidWorks.Interop.sldworks.View = Nothing
     Dim swSelMgr As SelectionMgr = Nothing
     Dim i As Integer, SelCount As Integer, selType As Long
-    Dim skObj As Object = Nothing, skXform As Object = Nothing, vPscale As Object = Nothing
-    Dim skp3Pnt(2) As Double
+    Dim selXform As Object = Nothing, skXform As Object = Nothing, vPscale As Object = Nothing
+    Dim scRatio(2) As Double
 
     swSelMgr = GetModelObj.SelectionManager
 
@@ -233,18 +233,18 @@ Sub GetSelectEntities()
         ' ScaleRatio holds the view scale as a numerator and a denominator. For example, 1 and 2
         ' give scaleRate 0.5.
         vPscale = skView.ScaleRatio
-        skp3Pnt(0) = vPscale(0)
-        skp3Pnt(1) = vPscale(1)
+        scRatio(0) = vPscale(0)
+        scRatio(1) = vPscale(1)
 
         ' A zero denominator is replaced by 1 before the division, so the division can never fail
         ' on zero.
-        If skp3Pnt(1) = 0 Then
-            skp3Pnt(1) = 1
+        If scRatio(1) = 0 Then
+            scRatio(1) = 1
         End If
 
         Dim xformScale As Double
         Dim scaleRate As Double
-        scaleRate = skp3Pnt(0) / skp3Pnt(1)
+        scaleRate = scRatio(0) / scRatio(1)
 
         ' A zero ratio is replaced by 1, so the scale sent onward is never 0.
         If scaleRate = 0 Then scaleRate = 1
@@ -280,19 +280,19 @@ Sub GetSelectEntities()
                     SetCurrentViewObj(skNView)
                     ' Each selected view gets a fresh transform array and its own offset
                     ' conversion, so one view's offset never accumulates into another's.
-                    skObj = skNView.GetXform        '2019.04.11
+                    selXform = skNView.GetXform        '2019.04.11
 
-                    If CDbl(skObj(2)) = 0 Then
+                    If CDbl(selXform(2)) = 0 Then
                         xformScale = 1
                     Else
-                        xformScale = CDbl(skObj(2))
+                        xformScale = CDbl(selXform(2))
                     End If
-                    skObj(0) = CDbl(skObj(0)) * 1000 / xformScale   '2019.04.11
-                    skObj(1) = CDbl(skObj(1)) * 1000 / xformScale   '2019.04.11
+                    selXform(0) = CDbl(selXform(0)) * 1000 / xformScale   '2019.04.11
+                    selXform(1) = CDbl(selXform(1)) * 1000 / xformScale   '2019.04.11
                 Else
                     ' With no owning view, the first view's converted offset is used. This is the
                     ' same array object as skXform, not a copy.
-                    skObj = skXform     '2019.04.11
+                    selXform = skXform     '2019.04.11
                 End If
 
                 ' Only swSelSKETCHSEGS produces output. Every other listed type is just printed
@@ -332,9 +332,9 @@ Sub GetSelectEntities()
                         ' The -1 mark takes the i-th object across all marks, which matches the
                         ' count and type calls above.
                         skSkSegment = swSelMgr.GetSelectedObject6(i, -1)
-                        ' skObj here is the offset array of the segment's own view, or of the
+                        ' selXform here is the offset array of the segment's own view, or of the
                         ' first view as a fallback, not the segment itself.
-                        PutSketchEntity(skSkSegment, skObj, scaleRate) '2019.04.11
+                        PutSketchEntity(skSkSegment, selXform, scaleRate) '2019.04.11
 
                     Case swSelSKETCHPOINTS 'swSelSKETCHPOINTS (11) - Sketch points 
                         Debug.Print("i = " & i & ", selType = swSelSKETCHPOINTS" & "(" & selType & ")")
@@ -678,12 +678,12 @@ Sub GetSelectEntities()
             Next i
         End If
 
-        skp3Pnt = Nothing : skp3Pnt = Nothing
+        scRatio = Nothing
         p3PntR = Nothing : p3PntS = Nothing : p3PntZ = Nothing
 
         skView = Nothing
         skNView = Nothing
-        skObj = Nothing : skXform = Nothing
+        selXform = Nothing : skXform = Nothing
         swSelMgr = Nothing
     End If
 End Sub
