@@ -144,7 +144,7 @@ Partial Module MDOutMain
                 swDim = dispInfo(dim_jj) 'get the disp dim defined by the dim_jj'th index maintained for display dims
                 ' Only types 1 and 5 carry this extra long, two points and two longs before the
                 ' precision field.
-                If dimType = swDimAngula Or dimType = swDimOrdAngula Then
+                If dimType = swDimAngular Or dimType = swDimOrdAngular Then
                     GetLongValue(dimInfo, dimReadAdd)
                     GetPolyPoints(dimInfo, dimReadAdd)
                     GetPolyPoints(dimInfo, dimReadAdd)
@@ -317,7 +317,7 @@ Partial Module MDOutMain
                         dim_jj = dim_jj + 1 'increments display dim index ONLY when the dim is drawn
 
                         '------------------------------------------------------------------------------------------
-                    Case swDimAngula
+                    Case swDimAngular
                         Dim angPnt(3) As Double, angPnts(3) As Double, angAbsPnts(3) As Double
 
                         Dim LDL As Double
@@ -574,7 +574,7 @@ Partial Module MDOutMain
 
                         dim_jj = dim_jj + 1 'increments display dim index ONLY when the dim is drawn
                         '------------------------------------------------------------------------------
-                    Case swDimOrdAngula
+                    Case swDimOrdAngular
                         Dim angPnt(3) As Double, angPnts(3) As Double, angAbsPnts(3) As Double
 
                         Dim LDL As Double

@@ -145,7 +145,7 @@ Module Utility
     'Define Constants
     '-------------------
     Public Const CHF_OPTION As Short = 1
-    Public Const PM_LEDERMODE As Long = 0
+    Public Const PM_LEADERMODE As Long = 0
     Public Const ENT_DEBUG As Long = 0
     Public Const DIM_ALGN As Long = 1
     Public Const CHK_ENT_ATTR As Long = 0
@@ -156,11 +156,11 @@ Module Utility
     ''' by two names could not tell them apart.
     ''' </summary>
     Public Const swDimLinear As Long = 0
-    Public Const swDimAngula As Long = 1
+    Public Const swDimAngular As Long = 1
     Public Const swDimRadial As Long = 2
     Public Const swDimOrdinate As Long = 3
     Public Const swDimChamfer As Long = 4
-    Public Const swDimOrdAngula As Long = 5
+    Public Const swDimOrdAngular As Long = 5
 
    
     Public swPbObj As UserProgressBar
