@@ -167,7 +167,6 @@ Partial Module MDOutMain
         swDispData = Nothing
         pnt = Nothing
         SLine = Nothing
-        swArc = Nothing
         Return True
     End Function
 
@@ -527,10 +526,7 @@ Partial Module MDOutMain
         postStr = Nothing
         HolF = Nothing
         ShafF = Nothing
-        dimStr = Nothing
         tolStr = Nothing
-        SURL = Nothing
-        EURL = Nothing
         preLTol = Nothing
         preUTol = Nothing
         postUTol = Nothing

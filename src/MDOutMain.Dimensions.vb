@@ -670,14 +670,6 @@ nxtDim:
         Erase GPnts
         Erase dimPnt3d
 
-        Erase dimPnt
-        Erase baseDimTlinePnt
-        Erase baseDimPntOff
-        Erase OldJogPnt
-        Erase baseDimPnt
-        Erase GPnts
-        Erase dimPnt3d
-
         pnt1 = Nothing
         pnt2 = Nothing
         pnt3 = Nothing

@@ -47,19 +47,19 @@ Function PutSplines(viewPos As Object, splArray As Object, ByRef sNum As Integer
             PutSplines = pDBObj.putSpln(numPnts, vertics, 0)
         End If
     Else
-        Dim reminSpln As Long
+        Dim fullSplns As Long
         Dim residualPnts As Long
         Dim splnVrtArray() As Double
 
         ' Each chunk holds 300 points, which is 600 doubles. For example, 750 points give two full
         ' chunks and a residual of 150, while 600 points give no residual chunk.
-        reminSpln = numPnts \ 300
+        fullSplns = numPnts \ 300
 
-        residualPnts = numPnts - reminSpln * 300
+        residualPnts = numPnts - fullSplns * 300
 
         ReDim splnVrtArray(602)
 
-        For ii = 0 To reminSpln - 1
+        For ii = 0 To fullSplns - 1
 
             ' A chunk after the first also starts at the last point of the one before, so the
             ' pieces meet.
@@ -80,12 +80,12 @@ Function PutSplines(viewPos As Object, splArray As Object, ByRef sNum As Integer
             ReDim splnVrtArray((residualPnts + closingV) * 2)
             ' The residual chunk starts at the last point of the previous chunk, so the two pieces
             ' meet.
-            splnVrtArray(0) = vertics(reminSpln * 600 - 2)
-            splnVrtArray(1) = vertics(reminSpln * 600 - 1)
+            splnVrtArray(0) = vertics(fullSplns * 600 - 2)
+            splnVrtArray(1) = vertics(fullSplns * 600 - 1)
 
             For jj = 1 To residualPnts - 1
-                splnVrtArray(jj * 2) = vertics((jj - 1) * 2 + reminSpln * 600)
-                splnVrtArray(jj * 2 + 1) = vertics((jj - 1) * 2 + 1 + reminSpln * 600)
+                splnVrtArray(jj * 2) = vertics((jj - 1) * 2 + fullSplns * 600)
+                splnVrtArray(jj * 2 + 1) = vertics((jj - 1) * 2 + 1 + fullSplns * 600)
 
             Next
 
@@ -208,18 +208,18 @@ Function PutPolySplinesSC(viewPos As Object, _
             PutPolySplinesSC = pDBObj.putSpln(numPnts - polycountSt, vertics, 0)
         End If
     Else
-        Dim reminSpln As Long
+        Dim fullSplns As Long
         Dim residualPnts As Long
         Dim splnVrtArray() As Double
         Dim seq As Long
 
-        reminSpln = numPnts \ 300
+        fullSplns = numPnts \ 300
 
-        residualPnts = numPnts - reminSpln * 300
+        residualPnts = numPnts - fullSplns * 300
 
         ReDim splnVrtArray(602)
 
-        For ii = 0 To reminSpln - 1
+        For ii = 0 To fullSplns - 1
 
             ' A chunk after the first also starts at the last point of the one before, so the
             ' pieces meet.
@@ -244,11 +244,11 @@ Function PutPolySplinesSC(viewPos As Object, _
             ' give a final piece of 151 points: the joint plus points 600 through 749.
             residualPnts = residualPnts + 1
             ReDim splnVrtArray(residualPnts * 2)
-            splnVrtArray(0) = vertics(reminSpln * 600 - 2)
-            splnVrtArray(1) = vertics(reminSpln * 600 - 1)
+            splnVrtArray(0) = vertics(fullSplns * 600 - 2)
+            splnVrtArray(1) = vertics(fullSplns * 600 - 1)
 
             For jj = 1 To residualPnts - 1
-                seq = (jj - 1) * 2 + reminSpln * 600
+                seq = (jj - 1) * 2 + fullSplns * 600
                 splnVrtArray(jj * 2) = vertics(seq)
                 splnVrtArray(jj * 2 + 1) = vertics(seq + 1)
             Next
@@ -323,7 +323,6 @@ Function PutAnnoLeader(ldrObj As Object, ldrStyle As Long, swAnn As Annotation, 
     End If
 
     Erase poss
-    Erase poss
     EndPoint = Nothing
     objedPnts = Nothing
     BndPntPos = Nothing
@@ -387,11 +386,6 @@ Function PutArrowHead(arwObj As Object, swAnn As Annotation, viewScaleRatio As D
     dbIndex = PutBlock(nk, "Arrow", arrTai, -1)
 
     nk.RemoveAll()
-
-    Erase arrTai
-    Erase arrHed
-    Erase rArV
-    Erase arrBkpnt
 
     Erase arrTai
     Erase arrHed
