@@ -625,7 +625,7 @@ Partial Module MDOutMain
                             End If
 
                             ' As in case 1, LC2 is zeroed only while this dimension is created and
-                            ' is restored at 577.
+                            ' is restored once it is put.
                             Call pDBObj.GetDefDspec(LDL, LC1, LC2, LC3, LC4, DimP, DimS, DimB, DimF)
                             Call pDBObj.SetDefDspec(LDL, LC1, 0.0, LC3, LC4, DimP, DimS, DimB, DimF)
 
